@@ -22,7 +22,7 @@ Partial Public Class FormMainPanel
 #Region "Code for Screen Hidden from WinStartUp"
     Private _sipOffset As Integer = 0 ' deals with the input panel
 
-    Public Declare Function SetSystemPowerState Lib "Coredll" (ByVal psState As String, ByVal StateFlags As Integer, ByVal Options As Integer) As Integer
+    Public Declare Function SetSystemPowerState Lib "Coredll" (<MarshalAs(UnmanagedType.LPStr)> ByVal psState As String, ByVal StateFlags As Integer, ByVal Options As Integer) As Integer
 
     Const PPN_UNATTENDEDMODE As Integer = 3
 
@@ -63,7 +63,7 @@ Partial Public Class FormMainPanel
     Public strRecipient As String
     Public aSalatTimes(4) As DateTime
     Public strSunrise As DateTime
-    Public Shared strAppFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+    Public Shared strAppFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
     '/MAIN
     Public Timer As Threading.Timer
     Public RunIt As Boolean
@@ -81,7 +81,7 @@ Partial Public Class FormMainPanel
     Private senseDownloading As String
 
     Public oItm As SensePanelButtonItem 'used for easier button disabler
-    Public FullAppName As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase
+    Public FullAppName As String = System.Reflection.Assembly.GetExecutingAssembly.Location
 
 
     Private WithEvents Notification1 As Notification
@@ -1296,6 +1296,77 @@ Partial Public Class FormMainPanel
     End Sub
 
 
+    Private Sub senseBtnStart_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            theNowDate = DateAndTime.Now
+            If Not ChangeDay(False) Then Exit Sub
+            TimeNow = theNowDate.ToShortTimeString
+            CheckTime()
+            dtNewDate = Date.MinValue
+            intTimeTo = SetNextAlarm()
+            Dim dtWakeUp As Date = dtNewDate.AddMinutes(-TimeReminderOffset)
+            Dim ExecTime As SYSTEMTIME
+            ExecTime.wYear = dtWakeUp.Year
+            ExecTime.wMonth = dtWakeUp.Month
+            ExecTime.wDayOfWeek = dtWakeUp.DayOfWeek
+            ExecTime.wDay = dtWakeUp.Day
+            ExecTime.wHour = dtWakeUp.Hour
+            ExecTime.wMinute = dtWakeUp.Minute
+            CeRunAppAtTime("""" & FullAppName & """,bg", ExecTime)
+            RemoveAllOutlookTasks()
+            SetOutlookTask(dtWakeUp)
+            RemoveAllOutlookCalendar()
+            sSetAppointment(dtWakeUp)
+            oItm = CType(sMainPanelListControl("senseBtnStart"), SensePanelButtonItem)
+            If Not oItm Is Nothing Then oItm.Enabled = False
+            oItm = CType(sMainPanelListControl("senseBtnStop"), SensePanelButtonItem)
+            If Not oItm Is Nothing Then oItm.Enabled = True
+        Catch ex As Exception
+            MessageBox.Show("ErrCode: SBS01")
+            MessageBox.Show(ex.Message)
+        End Try
+    End Sub
+
+    'reads the day of theNowDate (the next day when booNextDay) from the year's calendar
+    Public Function ChangeDay(ByVal booNextDay As Boolean) As Boolean
+        Try
+            If booNextDay Then theNowDate = theNowDate.Date.AddDays(1)
+            Dim strCalendar As String = strAppFolder & "\" & Format(theNowDate, "yyyy") & "_Calendar.txt"
+            If Not File.Exists(strCalendar) Then Return False
+            Dim aLabels() As Label = {LabelFajarTime, LabelSunrizeTime, LabelZoharTime, LabelAsarTime, LabelMagribTime, LabelIshaTime}
+            For Each strDay As String In File.ReadAllLines(strCalendar)
+                Dim aDay() As String = Split(strDay, " ")
+                If aDay(0) = Format(theNowDate, "yyyyMMdd") Then
+                    Dim aTimes(5) As Date
+                    For intTime As Integer = 0 To 5
+                        aTimes(intTime) = theNowDate.Date.Add(TimeSpan.Parse(aDay(intTime + 1)))
+                        aLabels(intTime).Text = Format(aTimes(intTime), "h:mm tt")
+                    Next
+                    strSunrise = aTimes(1)
+                    aSalatTimes = New Date() {aTimes(0), aTimes(2), aTimes(3), aTimes(4), aTimes(5)}
+                    AlarmDay = theNowDate.Date
+                    Return True
+                End If
+            Next
+        Catch ex As Exception
+            MessageBox.Show("ErrCode: CD01")
+            MessageBox.Show(ex.Message)
+        End Try
+        Return False
+    End Function
+
+    'at a wake time: the SMS naming the prayer and its time, and the azan
+    Private Sub CheckTime()
+        Dim aSalatText() As Integer = {47, 49, 50, 51, 52}
+        For intSalat As Integer = 0 To 4
+            If TimeNow = aSalatTimes(intSalat).AddMinutes(-TimeReminderOffset).ToShortTimeString Then
+                strRecipient = GetRecipient()
+                SendIt(SelectedLanguageText(aSalatText(intSalat)) & " " & Format(aSalatTimes(intSalat), "hh:mm tt"))
+                AzanCall(intSalat = 0)
+            End If
+        Next
+    End Sub
+
     Dim mOutlookSession As Microsoft.WindowsMobile.PocketOutlook.OutlookSession
     Dim mTask As Microsoft.WindowsMobile.PocketOutlook.Task
 
@@ -1923,7 +1994,7 @@ Partial Public Class FormMainPanel
         Else
 
             MenuItemAzan.Checked = True
-            SetOrGetAzanPathInReg("\Audio\Azan.mp3")
+            SetOrGetAzanPathInReg(strAppFolder & "\Audio\Azan.mp3")
         End If
     End Sub
     Private Function SetOrGetAzanPathInReg(ByRef regValue As Object) As String

@@ -9,7 +9,7 @@ Partial Public Class SettingsForm
     'Preyer Times Settings DD's IO
 
 
-    Private Sub FAIA1ComboItemIndexChanged(ByVal Sender As Object, ByVal Index As String)
+    Private Sub CalcomboitemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
         Try
 
             Dim item As SensePanelComboItem = Sender
@@ -36,7 +36,7 @@ Partial Public Class SettingsForm
     End Sub
 
     ' Fajr and Isha Angles Item Index Changed
-    Private Sub FAIA2ComboItemIndexChanged(ByVal Sender As Object, ByVal Index As String)
+    Private Sub Faia2ComboItemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
         Try
 
             Dim item As SensePanelComboItem = Sender
@@ -207,7 +207,7 @@ Partial Public Class SettingsForm
     End Sub
 
     ' Country, State, City Item Index Changed
-    Private Sub OnComboSelectedIndexChanged(ByVal Sender As Object, ByVal Index As Integer)
+    Private Sub iCountryCombo_OnSelectedValueChanged(ByVal Sender As Object, ByVal Index As Integer)
         Try
 
             Dim item As SensePanelComboItem = Sender

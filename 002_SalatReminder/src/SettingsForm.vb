@@ -109,7 +109,7 @@ Partial Public Class SettingsForm
     ''' to the folder of the running assembly.
     ''' </summary>
     Public strAppFolder As String = IO.Path.GetDirectoryName( _
-        System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase())
+        System.Reflection.Assembly.GetExecutingAssembly().Location)
 
     Declare Function CeRunAppAtTime Lib "coredll" (ByVal AppName As String, ByRef ExecTime As Date) As Boolean
 
@@ -566,6 +566,58 @@ Partial Public Class SettingsForm
             strTextCountry = ""
         Catch x As Exception
             MsgBox("ErrCode: OC01")
+            MsgBox(x.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Given "0": asks the prayer-time service for the link of the place's timetable, which then
+    ''' replaces "0" and goes into UpdateLink.Text; an unknown place or no answer leaves "0".
+    ''' Given a link: saves the timetable there as iNet.txt.
+    ''' </summary>
+    Private Sub ReceiveDataFile(ByRef receivedData As String)
+        Try
+            Dim client As New System.Net.WebClient()
+            If receivedData = "0" Then
+                Dim answer As String = client.DownloadString("http://updates.example/PrayerTimes/place?zip=" & Uri.EscapeDataString(strTextZip) & _
+                    "&city=" & Uri.EscapeDataString(strTextCity) & "&state=" & Uri.EscapeDataString(strTextState) & _
+                    "&country=" & Uri.EscapeDataString(strTextCountry) & "&juristic=" & intRadioButton & "&method=" & sPTCM & _
+                    "&fajrTwilight=" & fajrTwilight & "&ishaTwilight=" & ishaTwilight & "&ishaInterval=" & ishaInterval & _
+                    "&dhuhrInterval=" & Uri.EscapeDataString(dhuhrInterval) & "&maghribInterval=" & Uri.EscapeDataString(maghribInterval) & _
+                    "&daylight=" & daylight & "&year=" & Year(Now)).Trim()
+                If answer = "0" Or answer = "" Then
+                    MsgBox(SelectedLanguageText(104))
+                Else
+                    receivedData = answer
+                    UpdateLink.Text = answer
+                End If
+            Else
+                client.DownloadFile(receivedData, strAppFolder & "\iNet.txt")
+            End If
+        Catch x As Exception
+            MsgBox("ErrCode: RDF01")
+            MsgBox(x.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' iNet.txt, the timetable rows ("[dd-MM-yyyy]" and the six times), to this year's
+    ''' yyyy_Calendar.txt for the main program: a line a day, yyyyMMdd and the six times (Fajr,
+    ''' sunrise, Dhuhr, Asr, Maghrib, Isha as H:mm), split by spaces.
+    ''' </summary>
+    Private Sub FormatTimmingiNet()
+        Try
+            Dim calendar As New System.Text.StringBuilder
+            For Each row As String In File.ReadAllLines(strAppFolder & "\iNet.txt")
+                Dim fields() As String = row.Split(New Char() {" "c, "["c, "]"c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim day As Date
+                If fields.Length = 7 AndAlso Date.TryParseExact(fields(0), "dd-MM-yyyy", Nothing, Globalization.DateTimeStyles.None, day) Then
+                    calendar.AppendLine(Format(day, "yyyyMMdd") & " " & String.Join(" ", fields, 1, 6))
+                End If
+            Next
+            File.WriteAllText(strAppFolder & "\" & Year(Now) & "_Calendar.txt", calendar.ToString())
+        Catch x As Exception
+            MsgBox("ErrCode: FTI01")
             MsgBox(x.Message)
         End Try
     End Sub
