@@ -318,7 +318,7 @@ Partial Public Class FormMainPanel
         Application.Exit()
     End Sub
     Private Sub ExecuteOptions()
-        Dim SRSMS_OptionsStartInfo As New ProcessStartInfo(strAppFolder & "\SRSMS_Options.exe", "")
+        Dim SRSMS_OptionsStartInfo As New ProcessStartInfo(Path.Combine(strAppFolder, "SRSMS_Options.exe"), "")
         If File.Exists(SRSMS_OptionsStartInfo.FileName) Then
             SRSMS_OptionsStartInfo.UseShellExecute = True
             Process.Start(SRSMS_OptionsStartInfo)
@@ -565,6 +565,7 @@ Partial Public Class FormMainPanel
                     Me.Dispose()
                     Application.Exit()
                     If Not Notification1 Is Nothing Then Notification1.Dispose()
+                    Environment.Exit(0) 'Mono's Application.Run does not return for a form disposed in its Load
                 Else
                     If File.Exists(strAppFolder & "\" & Format(DateAndTime.Now, "yyyy") & "_Calendar.txt") Then
 

@@ -334,7 +334,7 @@ Partial Public Class SettingsForm
         Try
 
             Dim objStartInfo As ProcessStartInfo
-            objStartInfo = New ProcessStartInfo(strAppFolder & "\Salat Reminder - SMS.exe", "")
+            objStartInfo = New ProcessStartInfo(Path.Combine(strAppFolder, "Salat Reminder - SMS.exe"), "")
 
             ' Checking first lets a missing program show entry 82 instead of an exception.
             If System.IO.File.Exists(objStartInfo.FileName) = True Then

@@ -76,14 +76,14 @@ Namespace Microsoft.WindowsCE.Forms
             _window = New Form With {.Text = Caption, .Size = New Size(260, 150), .TopMost = True,
                 .FormBorderStyle = FormBorderStyle.FixedToolWindow, .ShowInTaskbar = False}
             Const link As String = "<a href=""([^""]*)"">(.*?)</a>"
+            Dim plain As String = Regex.Replace(Regex.Replace(Text, link, ""), "<br>", vbCrLf)
+            _window.Controls.Add(New Label With {.Text = Regex.Replace(plain, "<[^>]*>", "").Trim(), .Dock = DockStyle.Fill})
             For Each m As Match In Regex.Matches(Text, link)
                 Dim href As String = m.Groups(1).Value
                 Dim linkLabel As New LinkLabel With {.Text = m.Groups(2).Value, .Dock = DockStyle.Bottom, .TextAlign = ContentAlignment.MiddleRight}
                 AddHandler linkLabel.LinkClicked, Sub() RaiseEvent ResponseSubmitted(Me, New ResponseSubmittedEventArgs(href))
                 _window.Controls.Add(linkLabel)
             Next
-            Dim plain As String = Regex.Replace(Regex.Replace(Text, link, ""), "<br>", vbCrLf)
-            _window.Controls.Add(New Label With {.Text = Regex.Replace(plain, "<[^>]*>", "").Trim(), .Dock = DockStyle.Fill})
             If Icon IsNot Nothing Then _window.Icon = Icon
             _window.Show()
         End Sub
