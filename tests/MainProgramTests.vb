@@ -15,6 +15,7 @@ Public Class MainProgramTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _form.Dispose()
+        Directory.Delete(Folder, True)
     End Sub
 
     Private Function Item(ByVal name As String) As SensePanelItem

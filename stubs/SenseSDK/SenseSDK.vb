@@ -167,7 +167,7 @@ Namespace StedySoft.SenseSDK
             For Each i As SensePanelItem In shown
                 If i.Owner Is Nothing Then i.Added(Me)
                 If i.Visible Then
-                    i.SetBounds(0, y, ClientSize.Width, i.Height)
+                    i.SetBounds(0, y, ClientSize.Width - SystemInformation.VerticalScrollBarWidth, i.Height)
                     y += i.Height
                 End If
                 i.ShowItem(i.Visible)
