@@ -91,7 +91,6 @@ Friend Module Harness
     Public Sub Pick(ByVal item As Control, ByVal text As String)
         Dim combo As ComboBox = Inner(Of ComboBox)(item)
         combo.SelectedIndex = combo.FindStringExact(text)
-        CallPrivate(combo, "OnSelectionChangeCommitted", EventArgs.Empty)
     End Sub
 
     ' Runs action, answering each dialog it shows with the next answer (then "OK"): a button's

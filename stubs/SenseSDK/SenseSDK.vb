@@ -403,6 +403,7 @@ Namespace StedySoft.SenseSDK
 
         Private ReadOnly _label As New Label With {.Dock = DockStyle.Left, .Width = 90, .TextAlign = ContentAlignment.MiddleLeft}
         Private ReadOnly _combo As New ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDownList}
+        Private _setting As Boolean
 
         ' Raised when the user picks an entry, not when the code sets one.
         Public Event OnSelectedValueChanged(ByVal Sender As Object, ByVal Index As Integer)
@@ -412,7 +413,9 @@ Namespace StedySoft.SenseSDK
             Height = 30
             Controls.Add(_combo)
             Controls.Add(_label)
-            AddHandler _combo.SelectionChangeCommitted, Sub() RaiseEvent OnSelectedValueChanged(Me, _combo.SelectedIndex)
+            AddHandler _combo.SelectedIndexChanged, Sub()
+                                                        If Not _setting AndAlso _combo.SelectedIndex >= 0 Then RaiseEvent OnSelectedValueChanged(Me, _combo.SelectedIndex)
+                                                    End Sub
         End Sub
         Public ReadOnly Property Items As ComboBox.ObjectCollection
             Get
@@ -429,9 +432,11 @@ Namespace StedySoft.SenseSDK
                 Return If(SelectedItem Is Nothing, "", SelectedItem.Text)
             End Get
             Set(ByVal value As String)
+                _setting = True
                 For i As Integer = 0 To Items.Count - 1
-                    If CType(Items(i), Item).Text = value Then _combo.SelectedIndex = i : Return
+                    If CType(Items(i), Item).Text = value Then _combo.SelectedIndex = i
                 Next
+                _setting = False
             End Set
         End Property
         Public Property LabelText As String
@@ -590,6 +595,10 @@ Namespace StedySoft.SenseSDK.DrawingCE
         Public Event OnSenseClick(ByVal sender As Object)
         Public Sub New()
             BackColor = Color.FromArgb(32, 32, 32)
+        End Sub
+        Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+            MyBase.OnLoad(e)
+            Bounds = Screen.PrimaryScreen.Bounds
         End Sub
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
