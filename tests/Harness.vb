@@ -12,6 +12,8 @@ Friend Module Harness
     Private Function StartServer() As Process
         Dim port As Integer = 20000 + Process.GetCurrentProcess().Id Mod 20000
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
+        ' Each program run is a process of its own: the responses it leaves open must not use up this one's connections.
+        Net.ServicePointManager.DefaultConnectionLimit = 100
         Dim server As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(Bin, "UpdateServer.exe"), port, UpdateFolder)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         server.StandardOutput.ReadLine()
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()

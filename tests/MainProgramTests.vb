@@ -14,6 +14,7 @@ Public Class MainProgramTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        _form.Close()
         _form.Dispose()
         Directory.Delete(Folder, True)
     End Sub
@@ -55,12 +56,12 @@ Public Class MainProgramTests
         Start()
         Assert.Equal(FormMainPanel.SelectedLanguageText(41), _form.itmHeader.Text)
         Assert.False(CType(Member(_form, "MenuApp"), MenuItem).Enabled)
-        _form.Dispose()
+        _form.Close()
         WriteSettings()
         Dim second As New FormMainPanel()
         WithDialogs(AddressOf second.Show)
         Assert.Equal(FormMainPanel.SelectedLanguageText(40), second.itmHeader.Text)
-        second.Dispose()
+        second.Close()
     End Sub
 
     <Fact>
@@ -191,13 +192,13 @@ Public Class MainProgramTests
         Assert.True(IO.File.Exists(CStr(Reg("Azan"))))
         Assert.Equal(1, Reg("DisableSMS"))
         Assert.Equal("1", IO.File.ReadAllLines(Path.Combine(Folder, "Settings.ini"))(6))
-        _form.Dispose()
+        _form.Close()
         Dim restarted As New FormMainPanel()
         WithDialogs(AddressOf restarted.Show)
         Assert.True(CType(Member(restarted, "MenuItemAzan"), MenuItem).Checked)
         Assert.True(CType(Member(restarted, "MenuItemSMSDisabled"), MenuItem).Checked)
         Assert.True(CType(Member(restarted, "MenuApp"), MenuItem).Checked)
-        restarted.Dispose()
+        restarted.Close()
     End Sub
 
     <Fact>
