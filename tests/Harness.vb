@@ -37,6 +37,11 @@ Friend Module Harness
         Return Folder
     End Function
 
+    Public Sub CleanUp()
+        Directory.Delete(Folder, True)
+        Registry.CurrentUser.DeleteSubKeyTree("Software\Salat Reminder - SMS", False)
+    End Sub
+
     Public Function DeviceFile(ByVal name As String) As String()
         Dim file As String = Path.Combine(Folder, "config", "WindowsMobile", name)
         Return If(IO.File.Exists(file), IO.File.ReadAllLines(file), New String() {})
@@ -67,6 +72,15 @@ Friend Module Harness
     Public Sub AwayFromMinuteEnd()
         If Now.Second > 45 Then Threading.Thread.Sleep((61 - Now.Second) * 1000)
     End Sub
+
+    ' The process of the program exe that action starts, found by its command line.
+    Public Function Started(ByVal action As Action, ByVal exe As String) As Process
+        Dim before As Integer() = Process.GetProcesses().Select(Function(p) p.Id).ToArray()
+        action()
+        Threading.Thread.Sleep(3000)
+        Return Process.GetProcesses().Where(Function(p) Not before.Contains(p.Id)).
+            FirstOrDefault(Function(p) IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(exe))
+    End Function
 
     Public Function CallPrivate(ByVal target As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)

@@ -16,7 +16,7 @@ Public Class MainProgramTests
     Public Sub Dispose() Implements IDisposable.Dispose
         _form.Close()
         _form.Dispose()
-        Directory.Delete(Folder, True)
+        CleanUp()
     End Sub
 
     Private Function Item(ByVal name As String) As SensePanelItem
@@ -280,12 +280,8 @@ Public Class MainProgramTests
     <Fact>
     Public Sub CalendarSettingsStartsTheOptionsProgram()
         Start()
-        Dim before As Integer() = Process.GetProcesses().Select(Function(p) p.Id).ToArray()
-        CallPrivate(_form, "ExecuteOptions")
-        Threading.Thread.Sleep(3000)
-        Dim started As Process = Process.GetProcesses().Where(Function(p) Not before.Contains(p.Id)).
-            FirstOrDefault(Function(p) IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains("SRSMS_Options.exe"))
-        Assert.NotNull(started)
-        started.Kill()
+        Dim program As Process = Started(Sub() CallPrivate(_form, "ExecuteOptions"), "SRSMS_Options.exe")
+        Assert.NotNull(program)
+        program.Kill()
     End Sub
 End Class

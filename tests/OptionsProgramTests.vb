@@ -13,7 +13,7 @@ Public Class OptionsProgramTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _form.Dispose()
-        Directory.Delete(Folder, True)
+        CleanUp()
     End Sub
 
     Private Function Item(ByVal name As String) As SensePanelItem
@@ -162,12 +162,8 @@ Public Class OptionsProgramTests
     <Fact>
     Public Sub ExitStartsTheMainProgram()
         WithDialogs(AddressOf _form.Show)
-        Dim before As Integer() = Process.GetProcesses().Select(Function(p) p.Id).ToArray()
-        CallPrivate(_form, "ExecuteOptions")
-        Threading.Thread.Sleep(3000)
-        Dim started As Process = Process.GetProcesses().Where(Function(p) Not before.Contains(p.Id)).
-            FirstOrDefault(Function(p) IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains("Salat Reminder - SMS.exe"))
-        Assert.NotNull(started)
-        started.Kill()
+        Dim program As Process = Started(Sub() CallPrivate(_form, "ExecuteOptions"), "Salat Reminder - SMS.exe")
+        Assert.NotNull(program)
+        program.Kill()
     End Sub
 End Class
