@@ -499,9 +499,9 @@ Partial Public Class SettingsForm
 
                         If receivedData <> "0" Then
                             Dim strDataToWriteAllEntries As String
-                            ' The first line is the fetched data. LoadSettings reads it back into
-                            ' UpdateLink.Text, and that text is what the second ReceiveDataFile
-                            ' call receives.
+                            ' The first line is the fetched link. ReceiveDataFile also put it in
+                            ' UpdateLink.Text, which the second ReceiveDataFile call receives, and
+                            ' LoadSettings reads it back from here.
                             strDataToWriteAllEntries = receivedData & vbCrLf
                             strDataToWriteAllEntries = strDataToWriteAllEntries & strTextZip & vbCrLf
                             strDataToWriteAllEntries = strDataToWriteAllEntries & strTextCity & vbCrLf
