@@ -106,7 +106,7 @@ Namespace StedySoft.SenseSDK
             Dim found As SensePanelItem = CType(Item(name), SensePanelItem)
             If found Is Nothing Then Return
             _items.Remove(found)
-            For Each more In AllItems(_items).OfType(Of SensePanelMoreItem)()
+            For Each more In AllItems(_items).OfType(Of SensePanelMoreItem)().ToList()
                 more.Children.Remove(found)
             Next
             Controls.Remove(found)
