@@ -95,10 +95,6 @@ Friend Module Harness
         Return target.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
     End Function
 
-    Public Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As Object)
-        target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(target, value)
-    End Sub
-
     Public Function Inner(Of T As Control)(ByVal item As Control) As T
         Return item.Controls.OfType(Of T)().First()
     End Function
