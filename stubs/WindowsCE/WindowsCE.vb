@@ -80,9 +80,12 @@ Namespace Microsoft.WindowsCE.Forms
             _window.Controls.Add(New Label With {.Text = Regex.Replace(plain, "<[^>]*>", "").Trim(), .Dock = DockStyle.Fill})
             For Each m As Match In Regex.Matches(Text, link)
                 Dim href As String = m.Groups(1).Value
-                Dim linkLabel As New LinkLabel With {.Text = m.Groups(2).Value, .Dock = DockStyle.Bottom, .TextAlign = ContentAlignment.MiddleRight}
+                ' Placed at the lower right, not aligned there: Mono draws no link text aligned right.
+                Dim linkLabel As New LinkLabel With {.Text = m.Groups(2).Value, .AutoSize = True, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
                 AddHandler linkLabel.LinkClicked, Sub() RaiseEvent ResponseSubmitted(Me, New ResponseSubmittedEventArgs(href))
                 _window.Controls.Add(linkLabel)
+                linkLabel.Location = New Point(_window.ClientSize.Width - linkLabel.Width - 6, _window.ClientSize.Height - linkLabel.Height - 6)
+                linkLabel.BringToFront()
             Next
             If Icon IsNot Nothing Then _window.Icon = Icon
             _window.Show()
