@@ -2,6 +2,7 @@ Imports Microsoft.Win32
 Imports StedySoft.SenseSDK
 
 ' The main program, FormMainPanel, as its users start and use it.
+<Collection("Programs")>
 Public Class MainProgramTests
     Implements IDisposable
 
@@ -272,6 +273,9 @@ Public Class MainProgramTests
         IO.File.WriteAllText(Path.Combine(UpdateFolder, "LatestVersion"), "1.0.0.0")
         said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
         Assert.Contains(FormMainPanel.SelectedLanguageText(67), said(0))
+        IO.File.WriteAllText(Path.Combine(UpdateFolder, "LatestVersion"), "")
+        said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
+        Assert.Contains(FormMainPanel.SelectedLanguageText(69), said(0))
         IO.File.Delete(Path.Combine(UpdateFolder, "LatestVersion"))
         said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
         Assert.Contains("ErrCode: UC01", said(0))

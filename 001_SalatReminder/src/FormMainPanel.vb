@@ -1629,6 +1629,7 @@ Partial Public Class FormMainPanel
                 Dim ansMsgBox As Integer : ansMsgBox = 0
                 Application.DoEvents()
                 responseData = rStream.ReadToEnd()
+                response.Close()
 
                 If responseData <> "" Then
 
