@@ -6,17 +6,14 @@ Imports Microsoft.Win32
 Friend Module Harness
     Public ReadOnly Bin As String = Path.GetDirectoryName(GetType(Harness).Assembly.Location)
     Public ReadOnly UpdateFolder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "srsms-updates")).FullName
-    Private ReadOnly Server As Process = StartServer()
+    Public ReadOnly Server As Process = StartServer()
     Public Folder As String
 
     Private Function StartServer() As Process
         Dim port As Integer = 20000 + Process.GetCurrentProcess().Id Mod 20000
         Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & port)
-        ' Each program run is a process of its own: the responses it leaves open must not use up this one's connections.
-        Net.ServicePointManager.DefaultConnectionLimit = 100
         Dim server As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(Bin, "UpdateServer.exe"), port, UpdateFolder)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         server.StandardOutput.ReadLine()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()
         Return server
     End Function
 
@@ -156,3 +153,17 @@ Friend Module Harness
         Return String.Join(" | ", {form.Text}.Concat(fields).Concat(AllControls(form).Select(Function(c) c.Text)))
     End Function
 End Module
+
+' Both test classes share one collection, whose end stops the server stand-in.
+<CollectionDefinition("Programs")>
+Public Class ProgramsCollection
+    Implements ICollectionFixture(Of ServerStop)
+End Class
+
+Public Class ServerStop
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Kill()
+    End Sub
+End Class

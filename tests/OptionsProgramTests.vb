@@ -1,6 +1,7 @@
 Imports StedySoft.SenseSDK
 
 ' The options program, SettingsForm, as its users start and use it.
+<Collection("Programs")>
 Public Class OptionsProgramTests
     Implements IDisposable
 
