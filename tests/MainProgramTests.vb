@@ -267,17 +267,18 @@ Public Class MainProgramTests
         cab(0) = 77
         IO.File.WriteAllBytes(Path.Combine(UpdateFolder, "SalatReminder-SMS.CAB"), cab)
         IO.File.WriteAllText(Path.Combine(UpdateFolder, "LatestVersion"), "1.0.0.1")
-        Dim said As List(Of String) = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty), "Yes")
+        Dim check = Function(answer As String) WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty), answer)
+        Dim said As List(Of String) = check("Yes")
         Assert.Contains(FormMainPanel.SelectedLanguageText(65), said(0))
         Assert.Equal(cab, IO.File.ReadAllBytes(Path.Combine(Folder, "Update", "!SalatReminder-SMS.CAB")))
         IO.File.WriteAllText(Path.Combine(UpdateFolder, "LatestVersion"), "1.0.0.0")
-        said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
+        said = check("OK")
         Assert.Contains(FormMainPanel.SelectedLanguageText(67), said(0))
         IO.File.WriteAllText(Path.Combine(UpdateFolder, "LatestVersion"), "")
-        said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
+        said = check("OK")
         Assert.Contains(FormMainPanel.SelectedLanguageText(69), said(0))
         IO.File.Delete(Path.Combine(UpdateFolder, "LatestVersion"))
-        said = WithDialogs(Sub() CallPrivate(_form, "MenuItemUpdateCheck_Click", Nothing, EventArgs.Empty))
+        said = check("OK")
         Assert.Contains("ErrCode: UC01", said(0))
     End Sub
 
