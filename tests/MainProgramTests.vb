@@ -80,6 +80,8 @@ Public Class MainProgramTests
     Public Sub StopClearsTheScheduleTasksAndAppointmentsAndStartPutsThemBack()
         WriteSettings(appointment:="1")
         WriteCalendar(_today)
+        Dim task As String = "Subject=Dhuhr prayer at 01:00 PM" & vbTab & "Categories=Salat Reminder - SMS"
+        IO.File.WriteAllLines(Directory.CreateDirectory(Path.Combine(Folder, "config", "WindowsMobile")).FullName & "/tasks.txt", {task, task})
         Start()
         CallPrivate(_form, "OnButtonItemClick", Item("senseBtnStop"))
         Assert.Empty(DeviceFile("ceruns.txt"))
@@ -101,6 +103,9 @@ Public Class MainProgramTests
         WriteCalendar(Day(-300, -290, -280, -270, -260, -250), tomorrow)
         Start()
         Assert.Equal({WakeTime(tomorrow(0))}, DeviceFile("ceruns.txt"))
+        WriteCalendar(Day(-300, -290, -280, -270, -260, -250))
+        Dim said As List(Of String) = WithDialogs(Sub() CallPrivate(_form, "OnButtonItemClick", Item("senseBtnStart")))
+        Assert.Contains(said, Function(s) s.Contains("ErrCode: SBS01"))
     End Sub
 
     <Fact>

@@ -67,6 +67,9 @@ Public Class OptionsProgramTests
         Assert.Equal({"1", "1"}, {Item("EnableDhuhrInterval").Text, Item("EnableMagribInterval").Text})
         Assert.Equal(Text(135), CType(Item("DaylightCheckBox"), SensePanelCheckboxItem).PrimaryText)
         Assert.Equal("Salat Reminder - Options", CType(Member(_form, "senseSettingsHeader"), Control).Text)
+        CallPrivate(_form, "LoadCountriesInCombo")
+        Dim list As SenseListControl = CType(Member(_form, "senseListCtrl"), SenseListControl)
+        Assert.Single(list.Controls.OfType(Of SensePanelDividerItem)(), Function(d) d.PrimaryText = Text(84))
     End Sub
 
     <Fact>
@@ -150,6 +153,10 @@ Public Class OptionsProgramTests
         Assert.Contains(said, Function(s) s.Contains(Text(104)))
         Assert.Equal({"link", "", "Karachi", "", "PAKISTAN", "2", "0"}, Settings())
         Assert.False(IO.File.Exists(Path.Combine(Folder, Now.Year & "_Calendar.txt")))
+        Dim okItem As MenuItem = CType(Member(_form, "MenuItem_OK"), MenuItem)
+        Assert.True(_form.Enabled And okItem.Enabled)
+        Ok("Cancel")
+        Assert.True(okItem.Enabled)
     End Sub
 
     <Fact>

@@ -28,6 +28,7 @@ Partial Public Class FormMainPanel
 
     '/*Appointment
     Public Declare Function CeRunAppAtTime Lib "coredll" (ByVal AppName As String, ByRef ExecTime As SYSTEMTIME) As Boolean
+    Public Declare Function CeRunAppAtTime Lib "coredll" (ByVal AppName As String, ByVal ExecTime As IntPtr) As Boolean 'no time: the run is cancelled
 
     Private Declare Function PowerPolicyNotify Lib "coredll" (ByVal dwMessage As Integer, ByVal onOrOff As Integer) As Boolean
 
@@ -152,6 +153,7 @@ Partial Public Class FormMainPanel
             For intFiles = 0 To strFiles.Length - 1
                 mi = New MenuItem()
                 mi.Text = GetLanguageName(strFiles(intFiles))
+                mi.Tag = strFiles(intFiles)
 
                 If mi.Text <> "" Then
                     AddHandler mi.Click, AddressOf LanguageItemClicked
@@ -172,7 +174,7 @@ Partial Public Class FormMainPanel
             Dim strFiles(0) As String
             strFiles = Directory.GetFiles((strAppFolder & "\Languages"), "???.Language")
             If VerifyLanguage() Then
-                SetOrGetLanguagePathInReg(strFiles(MenuItemLanguageSelection.MenuItems.IndexOf(selectedMenuItem)))
+                SetOrGetLanguagePathInReg(selectedMenuItem.Tag)
                 SenseAPIs.SenseMessageBox.Show(SelectedLanguageText(79), Me.Text, SenseMessageBoxButtons.OK)
             End If
         Catch ex As Exception
@@ -206,7 +208,8 @@ Partial Public Class FormMainPanel
 
                 End If
             End If
-            Return regKey.GetValue("Language")
+            SetOrGetLanguagePathInReg = regKey.GetValue("Language")
+            regKey.Close()
         Catch ex As Exception
             SetOrGetLanguagePathInReg = ""
             MessageBox.Show("ErrCode: SOGL01")
@@ -227,7 +230,8 @@ Partial Public Class FormMainPanel
                     End If
                 End If
             End If
-            Return regKey.GetValue("rTime").ToString
+            SetOrGetReminderTimeFromReg = regKey.GetValue("rTime").ToString
+            regKey.Close()
         Catch ex As Exception
             SetOrGetReminderTimeFromReg = ""
             MessageBox.Show("ErrCode: SOGRT01")
@@ -237,8 +241,7 @@ Partial Public Class FormMainPanel
     Private Sub CancelCeSchedule()
         Dim AppToRun As String = """" & FullAppName & """,bg" 'run background actions only (see last part of command ,bg)
         Dim boolOutBoolean As Boolean
-        Dim ExecTime As SYSTEMTIME
-        boolOutBoolean = CeRunAppAtTime(AppToRun, ExecTime)
+        boolOutBoolean = CeRunAppAtTime(AppToRun, IntPtr.Zero)
     End Sub
 
     Private Function IsNumber(ByVal StringToCheck As String) As Boolean
@@ -289,7 +292,9 @@ Partial Public Class FormMainPanel
                         SendSMSMessage(selMulti(HowManyRecipients), strMsg)
                         Thread.Sleep(300)
                     Next
-                Catch
+                Catch ex As Exception
+                    MessageBox.Show("ErrCode: SMST01")
+                    MessageBox.Show(ex.Message)
                     RunIt = True
                     If Not Notification1 Is Nothing Then Notification1.Dispose()
                 End Try
@@ -480,6 +485,7 @@ Partial Public Class FormMainPanel
                 End If
             Loop
         End If
+        ol.Dispose()
         Return strRecipient
 
 
@@ -853,7 +859,7 @@ Partial Public Class FormMainPanel
         Dim omgr As New Microsoft.WindowsMobile.PocketOutlook.OutlookSession
         On Error Resume Next
         If omgr.Tasks.Items.Count > 0 Then
-            For intTasks As Integer = 0 To omgr.Tasks.Items.Count - 1
+            For intTasks As Integer = omgr.Tasks.Items.Count - 1 To 0 Step -1
                 myTask = omgr.Tasks.Items(intTasks)
                 If myTask.Categories = "Salat Reminder - SMS" Then
                     omgr.Tasks.Items.Remove(myTask)
@@ -898,9 +904,12 @@ Partial Public Class FormMainPanel
                     item = item + 1
                 End If
             Loop
-        Catch
+        Catch ex As Exception
+            MessageBox.Show("ErrCode: RAOC01")
+            MessageBox.Show(ex.Message)
         Finally
             appointment = Nothing
+            If omgr IsNot Nothing Then omgr.Dispose()
             omgr = Nothing
 
         End Try
@@ -957,6 +966,7 @@ Partial Public Class FormMainPanel
             appExist = False
         Finally
             appointment = Nothing
+            If omgr IsNot Nothing Then omgr.Dispose()
             omgr = Nothing
 
         End Try
@@ -1012,6 +1022,7 @@ Partial Public Class FormMainPanel
                     appointment.ReminderMinutesBeforeStart = CType(Me.TimeReminderOffset, Integer)
                     appointment.Update()
                     appointment = Nothing
+                    omgr.Dispose()
                     omgr = Nothing
 
                 End If
@@ -1075,6 +1086,7 @@ Partial Public Class FormMainPanel
                 If Not Notification1 Is Nothing Then Notification1.Dispose()
             Finally
                 mTask = Nothing
+                If mOutlookSession IsNot Nothing Then mOutlookSession.Dispose()
                 mOutlookSession = Nothing
             End Try
         Catch ex As Exception
@@ -1148,8 +1160,7 @@ Partial Public Class FormMainPanel
             End Select
             If Not item Is Nothing Then item.Enabled = True
             If dtNewDate = dtNewDate.MinValue Then
-                ChangeDay(True)
-                SetNextAlarm()
+                If ChangeDay(True) Then SetNextAlarm()
             End If
             SetNextAlarm = intNextAlarmTime
 
@@ -1580,6 +1591,7 @@ Partial Public Class FormMainPanel
         Try
             Dim regKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Salat Reminder - SMS")
             strReturnValue = regKey.GetValue(strName)
+            regKey.Close()
 
         Catch ex As Exception
             MessageBox.Show("ErrCode: GRV01")
@@ -1629,11 +1641,12 @@ Partial Public Class FormMainPanel
                 Dim ansMsgBox As Integer : ansMsgBox = 0
                 Application.DoEvents()
                 responseData = rStream.ReadToEnd()
+                rStream.Close()
                 response.Close()
 
                 If responseData <> "" Then
 
-                    If Replace(responseData, ".", "") > Replace(System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString, ".", "") Then
+                    If New Version(responseData) > System.Reflection.Assembly.GetExecutingAssembly.GetName.Version Then
                         ansMsgBox = SenseAPIs.SenseMessageBox.Show(SelectedLanguageText(65), SelectedLanguageText(66), SenseMessageBoxButtons.YesNo)
                         If ansMsgBox = vbYes Then
                             GetCabFile()
@@ -1928,6 +1941,7 @@ Partial Public Class FormMainPanel
                     If Not AzanNotification Is Nothing Then
                         WaitForSingleObject(soundCompletePointer, -1)
                         AzanNotification.Dispose()
+                        SndClose(hSound)
                     End If
                 Catch ex As Exception
                     MessageBox.Show("ErrCode: AC04")
@@ -2016,7 +2030,8 @@ Partial Public Class FormMainPanel
 
                 End If
             End If
-            Return regKey.GetValue("Azan")
+            SetOrGetAzanPathInReg = regKey.GetValue("Azan")
+            regKey.Close()
         Catch ex As Exception
             SetOrGetAzanPathInReg = ""
             MessageBox.Show("ErrCode: SOGA01")

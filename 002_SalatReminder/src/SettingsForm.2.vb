@@ -28,7 +28,7 @@ Partial Public Class SettingsForm
             'If an item with the id LocationDivider exists in the list, remove it
             If senseListCtrl.ItemExists("LocationDivider") Then senseListCtrl.RemoveItem("LocationDivider")
             'Add a section divider to the list
-            senseListCtrl.AddItem(New SensePanelDividerItem("SettingsDivider", SelectedLanguageText(84)))
+            senseListCtrl.AddItem(New SensePanelDividerItem("LocationDivider", SelectedLanguageText(84)))
 
             'Hide the unneeded separator
             iCountryCombo.ShowSeparator = False

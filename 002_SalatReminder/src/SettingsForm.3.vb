@@ -84,7 +84,7 @@ Partial Public Class SettingsForm
                     ITHanafi.PrimaryText = String.Format(SelectedLanguageText(118), ITHanafi.Name)
                     ' Both radio items share this group name, so they act as one group.
                     ITHanafi.GroupName = "RadioGroupJuristicMethods"
-                    ITHanafi.Status = ItemStatus.On
+                    ITHanafi.Status = ItemStatus.Off
                     ITHanafi.ShowSeparator = False
                     ' Attached only on creation, so re-enabling the section does not duplicate
                     ' OnRadioStatusChanged calls.

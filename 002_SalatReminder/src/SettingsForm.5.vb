@@ -294,14 +294,14 @@ Partial Public Class SettingsForm
             If item.Name = "HanafiRadioItem" Then
 
                 item.Status = ItemStatus.On
-                item = New SensePanelRadioItem("IHMRadioItem")
+                item = senseListCtrl("IHMRadioItem")
                 item.Status = ItemStatus.Off
 
             Else
 
                 ' The sender is always left On, so a click never turns a radio item off.
                 item.Status = ItemStatus.On
-                item = New SensePanelRadioItem("HanafiRadioItem")
+                item = senseListCtrl("HanafiRadioItem")
                 item.Status = ItemStatus.Off
             End If
         Catch ex As Exception

@@ -419,9 +419,9 @@ Partial Public Class SettingsForm
             '---- If zipcode field has less than 5 characters, then validate city and country.
             continueBool = True
             ' A zip of 5 or more characters is accepted on its own. A shorter one requires both
-            ' country and city.
+            ' country and city: one missing gives message 83, both missing message 85.
             If TextLen < 5 Then
-                If strTextCountry = "" Or strTextCity = "" Then
+                If strTextCountry = "" Xor strTextCity = "" Then
                     SenseMessageBox.Show(SelectedLanguageText(83), SelectedLanguageText(84))
                     continueBool = False
                     MenuItem_OK.Enabled = True
@@ -489,7 +489,7 @@ Partial Public Class SettingsForm
                         Application.DoEvents()
 
                         ' "0" is the no-data marker. Unless ReceiveDataFile replaces it, the
-                        ' settings file is neither written nor reloaded.
+                        ' settings file is neither written nor reloaded, and the list goes back.
                         Dim receivedData As String = "0"
 
                         TextboxItemCurrent.Text = TextboxItemCurrent.Text & vbCrLf & " " & SelectedLanguageText(96) & "..."
@@ -553,7 +553,12 @@ Partial Public Class SettingsForm
                             senseListCtrl.EndUpdate()
                             Me.Enabled = True
                             Me.Show()
+                        Else
+                            senseListCtrl.ShowParent()
+                            Me.Enabled = True
                         End If
+                    Else
+                        MenuItem_OK.Enabled = True
                     End If
                 End If
             End If

@@ -1,7 +1,8 @@
 /* Stand-in for coredll, the Windows CE system DLL, with the calls the programs make.
    CeRunAppAtTime records the run of an app string in ceruns.txt in the device folder, one line
-   "yyyy-mm-dd hh:mm<TAB>app" an app string, or clears it for an empty time. The power and volume
-   calls succeed, and WaitForSingleObject returns at once. */
+   "yyyy-mm-dd hh:mm<TAB>app" an app string, or clears it for no time (NULL); a time with no year
+   fails and changes nothing. The power and volume calls succeed, and WaitForSingleObject returns
+   at once. */
 #include "device.h"
 
 typedef struct {
@@ -13,6 +14,8 @@ static int volume = -1;
 int CeRunAppAtTime(const char *app, const SYSTEMTIME *time)
 {
     char path[4200], temp[4300], line[8192];
+    if (time && !time->wYear)
+        return 0;
     device_path(path, sizeof path, "ceruns.txt");
     snprintf(temp, sizeof temp, "%s.new", path);
     FILE *in = fopen(path, "r"), *out = fopen(temp, "w");
@@ -25,7 +28,7 @@ int CeRunAppAtTime(const char *app, const SYSTEMTIME *time)
     }
     if (in)
         fclose(in);
-    if (time && time->wYear)
+    if (time)
         fprintf(out, "%04d-%02d-%02d %02d:%02d\t%s\n", time->wYear, time->wMonth, time->wDay,
                 time->wHour, time->wMinute, app);
     fclose(out);
