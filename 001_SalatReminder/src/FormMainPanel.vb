@@ -171,8 +171,6 @@ Partial Public Class FormMainPanel
         Application.DoEvents()
         Try
             Dim selectedMenuItem As MenuItem = CType(sender, MenuItem)
-            Dim strFiles(0) As String
-            strFiles = Directory.GetFiles((strAppFolder & "\Languages"), "???.Language")
             If VerifyLanguage() Then
                 SetOrGetLanguagePathInReg(selectedMenuItem.Tag)
                 SenseAPIs.SenseMessageBox.Show(SelectedLanguageText(79), Me.Text, SenseMessageBoxButtons.OK)
