@@ -44,6 +44,10 @@ Friend Module Harness
         Return If(IO.File.Exists(file), IO.File.ReadAllLines(file), New String() {})
     End Function
 
+    Public Sub WriteDeviceFile(ByVal name As String, ByVal ParamArray lines() As String)
+        IO.File.WriteAllLines(Path.Combine(Directory.CreateDirectory(Path.Combine(Folder, "config", "WindowsMobile")).FullName, name), lines)
+    End Sub
+
     Public Sub WriteFile(ByVal name As String, ByVal ParamArray lines() As String)
         IO.File.WriteAllLines(Path.Combine(Folder, name), lines)
     End Sub

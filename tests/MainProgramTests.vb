@@ -81,7 +81,7 @@ Public Class MainProgramTests
         WriteSettings(appointment:="1")
         WriteCalendar(_today)
         Dim task As String = "Subject=Dhuhr prayer at 01:00 PM" & vbTab & "Categories=Salat Reminder - SMS"
-        IO.File.WriteAllLines(Directory.CreateDirectory(Path.Combine(Folder, "config", "WindowsMobile")).FullName & "/tasks.txt", {task, task})
+        WriteDeviceFile("tasks.txt", task, task)
         Start()
         CallPrivate(_form, "OnButtonItemClick", Item("senseBtnStop"))
         Assert.Empty(DeviceFile("ceruns.txt"))
@@ -158,8 +158,7 @@ Public Class MainProgramTests
         WriteSettings()
         WriteCalendar(_today)
         WriteFile("Recipient(s).txt", "15555550100")
-        IO.File.WriteAllLines(Directory.CreateDirectory(Path.Combine(Folder, "config", "WindowsMobile")).FullName & "/contacts.txt",
-            {"FileAs=Ann" & vbTab & "MobileTelephoneNumber=15555550111", "FileAs=Bob" & vbTab & "MobileTelephoneNumber=15555550122"})
+        WriteDeviceFile("contacts.txt", "FileAs=Ann" & vbTab & "MobileTelephoneNumber=15555550111", "FileAs=Bob" & vbTab & "MobileTelephoneNumber=15555550122")
         Start()
         WithDialogs(Sub() CallPrivate(_form, "OnButtonItemClick", Item("senseBtnRecipient")), "pick:1", "No")
         Dim box As SensePanelTextboxItem = CType(Item("Recipients"), SensePanelTextboxItem)
