@@ -5,7 +5,7 @@ Partial Public Class SettingsForm
 
     '################################
     '#                              #
-    '# Settings - Language          #
+    '# Settings - Place and Method  #
     '#                              #
     '################################
    
