@@ -170,7 +170,7 @@ Public Class OptionsProgramTests
     <Fact>
     Public Sub ExitStartsTheMainProgram()
         WithDialogs(AddressOf _form.Show)
-        Dim program As Process = Started(Sub() CallPrivate(_form, "ExecuteOptions"), "Salat Reminder - SMS.exe")
+        Dim program As Process = Started(Sub() CallPrivate(_form, "ExecuteSalatReminder"), "Salat Reminder - SMS.exe")
         Assert.NotNull(program)
         program.Kill()
     End Sub

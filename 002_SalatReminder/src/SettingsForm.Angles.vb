@@ -33,7 +33,7 @@ Partial Public Class SettingsForm
                     objComboItem.SelectedText = SelectedLanguageText(129)
                 Else
                     objComboItem = New SensePanelComboItem("FAIA1ComboItem")
-                    AddHandler objComboItem.OnSelectedValueChanged, AddressOf CalcomboitemOnSelectedValueChanged
+                    AddHandler objComboItem.OnSelectedValueChanged, AddressOf FajrComboItemOnSelectedValueChanged
                     objComboItem.ShowSeparator = False
                     objComboItem.LabelText = SelectedLanguageText(3) & ":" ' salat 
                     ' Value "0" marks no angle chosen, so code that reads the value must treat "0"
@@ -159,7 +159,7 @@ Partial Public Class SettingsForm
                     ' First creation of the second list. Its handler is attached only here, so
                     ' repeated shows never stack handlers.
                     objComboItem = New SensePanelComboItem("FAIA2ComboItem")
-                    AddHandler objComboItem.OnSelectedValueChanged, AddressOf Faia2ComboItemOnSelectedValueChanged
+                    AddHandler objComboItem.OnSelectedValueChanged, AddressOf IshaComboItemOnSelectedValueChanged
                     objComboItem.ShowSeparator = False
                     ' The label is set only at creation and is not changed when the list is
                     ' refilled for the other mode.

@@ -9,7 +9,7 @@ Partial Public Class SettingsForm
     'Preyer Times Settings DD's IO
 
 
-    Private Sub CalcomboitemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
+    Private Sub FajrComboItemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
         Try
 
             Dim item As SensePanelComboItem = Sender
@@ -35,8 +35,8 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    ' Fajr and Isha Angles Item Index Changed
-    Private Sub Faia2ComboItemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
+    ' Isha angle or delay changed
+    Private Sub IshaComboItemOnSelectedValueChanged(ByVal Sender As Object, ByVal Index As String)
         Try
 
             Dim item As SensePanelComboItem = Sender
@@ -63,7 +63,7 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    'Enable Dhuhr Interval Self #11
+    'Enable Dhuhr Interval
     Private Sub sEnableDhuhrInterval()
         Try
 
@@ -126,7 +126,7 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    'Enable Magrib Interval Self #12
+    'Enable Magrib Interval
     Private Sub sEnableMagribInterval()
         Try
 
@@ -158,7 +158,7 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    'Enable Daylight Self #13
+    'Enable Daylight
     Private Sub sEnableDaylight()
         Try
 
@@ -285,7 +285,7 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    'Hanafi Radio Item Status Changed Self
+    'Juristic Radio Item Status Changed
     Private Sub OnRadioStatusChanged(ByVal Sender As Object, ByVal Status As ItemStatus)
         Try
 
@@ -311,7 +311,7 @@ Partial Public Class SettingsForm
     End Sub
 
 
-    Private Sub frmListDemo_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub SettingsForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Verify and Read Language Chosen By User.
         Call readLanguage()
@@ -352,7 +352,7 @@ Partial Public Class SettingsForm
 
             sEnableCityState()
 
-            HanfiShafi(1)
+            JuristicMethods(1)
             PrayerTimesCalculationMethods(1)
 
 
@@ -385,11 +385,11 @@ Partial Public Class SettingsForm
     End Sub
 
 
-    Private Sub frmListDemo_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub SettingsForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
     End Sub
 
-    Private Sub frmListDemo_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+    Private Sub SettingsForm_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
 
     End Sub
 
@@ -465,7 +465,7 @@ Partial Public Class SettingsForm
 
     End Sub
 
-    Private Sub ColaspeItem(ByVal itmLoading As SensePanelTextboxItem)
+    Private Sub CollapseItem(ByVal itmLoading As SensePanelTextboxItem)
         Try
 
 

@@ -68,9 +68,9 @@ Partial Public Class SettingsForm
     ''' <summary>
     ''' Any value other than 1 removes the divider and both radio items.
     ''' </summary>
-    Private Sub HanfiShafi(ByVal iniOnOff As Integer)
+    Private Sub JuristicMethods(ByVal intOnOff As Integer)
         Try
-            If iniOnOff = 1 Then
+            If intOnOff = 1 Then
                 If senseListCtrl.ItemExists("JuristicMethodsDevider") = False Then
                     senseListCtrl.AddItem(New SensePanelDividerItem("JuristicMethodsDevider", SelectedLanguageText(117)))
                 End If

@@ -280,7 +280,7 @@ Partial Public Class SettingsForm
                 txtboxPanelItem.Text = strTextZip
             End If
 
-            HanfiShafi(1)
+            JuristicMethods(1)
             PrayerTimesCalculationMethods(1)
 
             radioButtonPanelItem = senseListCtrl("HanafiRadioItem")
@@ -307,7 +307,7 @@ Partial Public Class SettingsForm
             ' open, acts as Back.
             If MenuItem_Cancel.Text = SelectedLanguageText(102) Then
                 Me.Enabled = False
-                ExecuteOptions()
+                ExecuteSalatReminder()
                 senseListCtrl.FocusedItem = senseListCtrl("sTextCountry")
                 senseListCtrl.Refresh()
                 senseListCtrl.Update()
@@ -330,7 +330,7 @@ Partial Public Class SettingsForm
         End Try
     End Sub
 
-    Private Sub ExecuteOptions()
+    Private Sub ExecuteSalatReminder()
         Try
 
             Dim objStartInfo As ProcessStartInfo
@@ -543,7 +543,7 @@ Partial Public Class SettingsForm
 
                             File.Delete(strAppFolder & "\iNet.txt")
 
-                            ColaspeItem(senseListCtrl("LoadingText"))
+                            CollapseItem(senseListCtrl("LoadingText"))
                             senseListCtrl.ShowParent()
                             senseListCtrl.FocusedItem = senseListCtrl("sTextCountry")
                             ' The file just written is read back, so the controls and
