@@ -35,7 +35,7 @@ Partial Public Class SettingsForm
                     objComboItem = New SensePanelComboItem("FAIA1ComboItem")
                     AddHandler objComboItem.OnSelectedValueChanged, AddressOf FajrComboItemOnSelectedValueChanged
                     objComboItem.ShowSeparator = False
-                    objComboItem.LabelText = SelectedLanguageText(3) & ":" ' salat 
+                    objComboItem.LabelText = SelectedLanguageText(3) & ":" ' fajr
                     ' Value "0" marks no angle chosen, so code that reads the value must treat "0"
                     ' as "none", not as zero degrees.
                     objComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(129), "0")) 'NoSelection
@@ -163,7 +163,7 @@ Partial Public Class SettingsForm
                     objComboItem.ShowSeparator = False
                     ' The label is set only at creation and is not changed when the list is
                     ' refilled for the other mode.
-                    objComboItem.LabelText = SelectedLanguageText(8) & ":" ' facr
+                    objComboItem.LabelText = SelectedLanguageText(8) & ":" ' isha
                     If booIshaTime = False Then
                         ' Same degree entries as the first list; keep all three copies the same.
                         objComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(129), "0"))

@@ -75,8 +75,8 @@ Partial Public Class SettingsForm
             ' single LostFocus handler on it.
             If (senseListCtrl.ItemExists("EnableDhuhrInterval")) Then
 
-                Dim dty As SensePanelTextboxItem = senseListCtrl("EnableDhuhrInterval")
-                dty.Text = "1"
+                Dim intervalItem As SensePanelTextboxItem = senseListCtrl("EnableDhuhrInterval")
+                intervalItem.Text = "1"
 
             Else
 
@@ -132,21 +132,21 @@ Partial Public Class SettingsForm
 
             If (senseListCtrl.ItemExists("EnableMagribInterval")) Then
 
-                Dim dty As SensePanelTextboxItem = senseListCtrl("EnableMagribInterval")
-                dty.Text = "1"
+                Dim intervalItem As SensePanelTextboxItem = senseListCtrl("EnableMagribInterval")
+                intervalItem.Text = "1"
 
             Else
 
-                Dim newItem1 As New SensePanelTextboxItem("EnableMagribInterval")
+                Dim newItem As New SensePanelTextboxItem("EnableMagribInterval")
 
-                newItem1.LayoutSytle = SenseTexboxLayoutStyle.StandardDocked
+                newItem.LayoutSytle = SenseTexboxLayoutStyle.StandardDocked
 
 
-                newItem1.LabelText = SelectedLanguageText(134) & ":"
-                newItem1.Text = "1"
-                newItem1.ShowSeparator = False
-                AddHandler newItem1.LostFocus, AddressOf SetInterval
-                senseListCtrl.AddItem(newItem1)
+                newItem.LabelText = SelectedLanguageText(134) & ":"
+                newItem.Text = "1"
+                newItem.ShowSeparator = False
+                AddHandler newItem.LostFocus, AddressOf SetInterval
+                senseListCtrl.AddItem(newItem)
 
 
             End If
@@ -162,12 +162,7 @@ Partial Public Class SettingsForm
     Private Sub sEnableDaylight()
         Try
 
-            If (senseListCtrl.ItemExists("DaylightCheckBox")) Then
-
-                Dim dty As SensePanelCheckboxItem = senseListCtrl("DaylightCheckBox")
-
-
-            Else
+            If (Not senseListCtrl.ItemExists("DaylightCheckBox")) Then
 
                 Dim newItem As New SensePanelCheckboxItem("DaylightCheckBox")
                 ' If language string 135 holds {0}, the item name is put in its place. A stray
@@ -193,10 +188,9 @@ Partial Public Class SettingsForm
 
             If CType(item.Status, ItemStatus) = ItemStatus.On Then
 
-                ' daylight is a String, so it receives "1" or "0".
-                daylight = 1
+                daylight = "1"
             Else
-                daylight = 0
+                daylight = "0"
 
             End If
 
@@ -226,50 +220,50 @@ Partial Public Class SettingsForm
                             ' name.
                             sEnableCityState()
 
-                            Dim item1 As SensePanelTextboxItem = senseListCtrl("sTextCity")
-                            item1.Visible = False
-                            item1.Text = ""
-                            Dim item4 As SensePanelTextboxItem = senseListCtrl("sTextState")
-                            item4.Visible = False
-                            item4.Text = ""
+                            Dim cityItem As SensePanelTextboxItem = senseListCtrl("sTextCity")
+                            cityItem.Visible = False
+                            cityItem.Text = ""
+                            Dim stateItem As SensePanelTextboxItem = senseListCtrl("sTextState")
+                            stateItem.Visible = False
+                            stateItem.Text = ""
 
                         Else
 
-                            Dim item1 As SensePanelTextboxItem = senseListCtrl("sTextCity")
-                            item1.Visible = False
-                            item1.Text = ""
-                            Dim item4 As SensePanelTextboxItem = senseListCtrl("sTextState")
-                            item4.Visible = False
+                            Dim cityItem As SensePanelTextboxItem = senseListCtrl("sTextCity")
+                            cityItem.Visible = False
+                            cityItem.Text = ""
+                            Dim stateItem As SensePanelTextboxItem = senseListCtrl("sTextState")
+                            stateItem.Visible = False
 
                         End If
                         sEnableZipCode(True)
                     Else
-                        Dim item1 As SensePanelTextboxItem
+                        Dim zipItem As SensePanelTextboxItem
                         If Not senseListCtrl.ItemExists("sTextZipCode") Then
 
                             sEnableZipCode(True)
 
-                            item1 = senseListCtrl("sTextZipCode")
-                            item1.Visible = False
+                            zipItem = senseListCtrl("sTextZipCode")
+                            zipItem.Visible = False
 
                         Else
 
-                            item1 = senseListCtrl("sTextZipCode")
-                            item1.Visible = False
+                            zipItem = senseListCtrl("sTextZipCode")
+                            zipItem.Visible = False
 
                         End If
-                        item1.Text = ""
+                        zipItem.Text = ""
 
 
                         sEnableCityState()
 
 
-                        Dim item2 As SensePanelTextboxItem = senseListCtrl("sTextCity")
+                        Dim cityItem As SensePanelTextboxItem = senseListCtrl("sTextCity")
 
-                        item2.Text = ""
-                        Dim item3 As SensePanelTextboxItem = senseListCtrl("sTextState")
+                        cityItem.Text = ""
+                        Dim stateItem As SensePanelTextboxItem = senseListCtrl("sTextState")
 
-                        item3.Text = ""
+                        stateItem.Text = ""
 
                     End If
             End Select
@@ -347,7 +341,7 @@ Partial Public Class SettingsForm
 
 
             LoadCountriesInCombo()
-            Dim xItem As SensePanelComboItem
+            Dim angleCombo As SensePanelComboItem
             sEnableZipCode(False)
 
             sEnableCityState()
@@ -359,11 +353,10 @@ Partial Public Class SettingsForm
             ' The Fajr and Isha combos are built up front but hidden, so later code can find them
             ' by name.
             FajrAndIshaAngles(1, False)
-            xItem = senseListCtrl("FAIA1ComboItem")
-            xItem.Visible = False
-            xItem = senseListCtrl("FAIA2ComboItem")
-            xItem.Visible = False
-            xItem = Nothing
+            angleCombo = senseListCtrl("FAIA1ComboItem")
+            angleCombo.Visible = False
+            angleCombo = senseListCtrl("FAIA2ComboItem")
+            angleCombo.Visible = False
 
             sEnableDhuhrInterval()
             sEnableMagribInterval()
@@ -443,7 +436,7 @@ Partial Public Class SettingsForm
         MenuItem_Cancel.Text = ""
         MenuItem_Cancel.Text = SelectedLanguageText(101)
 
-        Dim xItem As SensePanelTextboxItem
+        Dim loadingText As SensePanelTextboxItem
 
         ' The loading item grows in 16-pixel steps from Height/6.1 to just past Height/1.3. With
         ' Height 320 it starts at 52, targets 246 and ends at 260 after 13 repaints. CType rounds
@@ -455,8 +448,8 @@ Partial Public Class SettingsForm
 
             senseListCtrl.BeginUpdate()
             iHeightCur = iHeightCur + 16
-            xItem = senseListCtrl("LoadingText")
-            xItem.Height = iHeightCur
+            loadingText = senseListCtrl("LoadingText")
+            loadingText.Height = iHeightCur
 
 
             senseListCtrl.EndUpdate()

@@ -92,9 +92,7 @@ Partial Public Class SettingsForm
                     senseListCtrl.AddItem(ITHanafi)
                 End If
 
-                If senseListCtrl.ItemExists("IHMRadioItem") = True Then
-                    Dim ITShafi As SensePanelRadioItem = senseListCtrl("IHMRadioItem")
-                Else
+                If senseListCtrl.ItemExists("IHMRadioItem") = False Then
                     Dim ITShafi As New SensePanelRadioItem("IHMRadioItem")
                     ITShafi.PrimaryText = String.Format(SelectedLanguageText(119), ITShafi.Name)
                     ITShafi.GroupName = "RadioGroupJuristicMethods"
@@ -138,14 +136,14 @@ Partial Public Class SettingsForm
                     ITPTCMDComboItem.LabelText = ""
                     ' Stored values do not follow list order (0, 4, 5, 3, 1, 2, 6, 7), so code
                     ' reading the choice must use Value, not the position in the list.
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(121), CStr(0)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(122), CStr(4)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(123), CStr(5)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(124), CStr(3)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(125), CStr(1)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(126), CStr(2)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(127), CStr(6)))
-                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(127) & " " & SelectedLanguageText(62) & " " & SelectedLanguageText(128), CStr(7)))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(121), "0"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(122), "4"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(123), "5"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(124), "3"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(125), "1"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(126), "2"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(127), "6"))
+                    ITPTCMDComboItem.Items.Add(New SensePanelComboItem.Item(SelectedLanguageText(127) & " " & SelectedLanguageText(62) & " " & SelectedLanguageText(128), "7"))
 
                     ' Set the default selection by using the SelectedText
                     ITPTCMDComboItem.SelectedText = SelectedLanguageText(121)
@@ -185,10 +183,10 @@ Partial Public Class SettingsForm
                 Case Else
                     ' Any exception in this block jumps to the outer Catch, skipping the interval
                     ' and daylight refresh and leaving sPTCM unchanged.
-                    Dim IBitem1 As SensePanelComboItem = senseListCtrl.Item("FAIA1ComboItem")
-                    IBitem1.Visible = False
-                    IBitem1 = senseListCtrl.Item("FAIA2ComboItem")
-                    IBitem1.Visible = False
+                    Dim angleCombo As SensePanelComboItem = senseListCtrl.Item("FAIA1ComboItem")
+                    angleCombo.Visible = False
+                    angleCombo = senseListCtrl.Item("FAIA2ComboItem")
+                    angleCombo.Visible = False
             End Select
 
             sEnableDhuhrInterval()

@@ -153,22 +153,20 @@ Partial Public Class SettingsForm
     Private Sub readLanguage()
         Dim readLine As String
         Dim languageParts As String()
-        Dim i1 As Integer
         Dim streamFile As StreamReader = Nothing
 
         Try
             readLine = ""
             ' Passing "" reads the stored language path without changing it.
             streamFile = System.IO.File.OpenText(SetOrGetLanguagePathInReg(""))
-            i1 = 0
-            For I5 As Integer = 0 To 137
+            For lineIndex As Integer = 0 To 137
                 readLine = streamFile.ReadLine()
                 languageParts = Split(readLine, "=")
 
                 ' Each line must look like "key=text". Only the segment after the first "=" and
                 ' before any second "=" is kept. A line with no "=", or fewer than 138 lines,
                 ' throws and ends the application.
-                SelectedLanguageText(I5) = languageParts(1)
+                SelectedLanguageText(lineIndex) = languageParts(1)
             Next
         Catch ex As Exception
 
@@ -287,9 +285,9 @@ Partial Public Class SettingsForm
             ' "2" turns on the Hanafi item and "1" the IHM item. Any other value leaves the
             ' statuses as they are.
             readLine = streamSettingsFile.ReadLine
-            If readLine = CStr(2) Then
+            If readLine = "2" Then
                 radioButtonPanelItem.Status = ItemStatus.On
-            ElseIf readLine = CStr(1) Then
+            ElseIf readLine = "1" Then
                 radioButtonPanelItem = senseListCtrl("IHMRadioItem")
                 If Not (radioButtonPanelItem Is Nothing) Then
                     radioButtonPanelItem.Status = ItemStatus.On
@@ -453,8 +451,8 @@ Partial Public Class SettingsForm
 
                     Dim myMsgBox As MsgBoxResult
 
-                    ' Style 1 is OK/Cancel, and only OK continues to the fetch.
-                    myMsgBox = MsgBox(SelectedLanguageText(91) & vbCrLf & vbCrLf & SelectedLanguageText(92), 1, SelectedLanguageText(93))
+                    ' Only OK continues to the fetch.
+                    myMsgBox = MsgBox(SelectedLanguageText(91) & vbCrLf & vbCrLf & SelectedLanguageText(92), MsgBoxStyle.OkCancel, SelectedLanguageText(93))
 
                     If myMsgBox = MsgBoxResult.Ok Then
 
