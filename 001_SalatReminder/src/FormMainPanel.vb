@@ -63,7 +63,7 @@ Partial Public Class FormMainPanel
     Public strProgFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\Salat Reminder - SMS"
     Public strRecipient As String
     Public aSalatTimes(4) As DateTime
-    Public strSunrise As DateTime
+    Public dtSunrise As DateTime
     Public Shared strAppFolder As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
     '/MAIN
     Public Timer As Threading.Timer
@@ -97,15 +97,15 @@ Partial Public Class FormMainPanel
         Dim LanguageReader As StreamReader = Nothing
         Try
             Dim LanguageStartPosition As Integer
-            Dim LanguageFile As String
+            Dim LanguageLine As String
             Dim tempArray() As String
-            LanguageFile = ""
+            LanguageLine = ""
             LanguageReader = File.OpenText(SetOrGetLanguagePathInReg(""))
             LanguageStartPosition = 0
             Dim getIndex As Integer
             For getIndex = 0 To 80
-                LanguageFile = LanguageReader.ReadLine
-                tempArray = Split(LanguageFile, "=")
+                LanguageLine = LanguageReader.ReadLine
+                tempArray = Split(LanguageLine, "=")
                 SelectedLanguageText(getIndex) = tempArray(1)
             Next
 
@@ -263,7 +263,7 @@ Partial Public Class FormMainPanel
 
     End Function
     Private Sub MenuItem_SMSTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem_SMSTest.Click
-        Dim HowManyRecipients As Integer
+        Dim intRecipient As Integer
         Dim strMsg As String
         Dim strRecipients As String
         Dim selMulti() As String = Nothing
@@ -285,9 +285,9 @@ Partial Public Class FormMainPanel
                 Try
                     selMulti = Split(strRecipients, ";")
 
-                    For HowManyRecipients = 0 To selMulti.Length - 1
+                    For intRecipient = 0 To selMulti.Length - 1
 
-                        SendSMSMessage(selMulti(HowManyRecipients), strMsg)
+                        SendSMSMessage(selMulti(intRecipient), strMsg)
                         Thread.Sleep(300)
                     Next
                 Catch ex As Exception
@@ -394,7 +394,7 @@ Partial Public Class FormMainPanel
         Me.Enabled = True
     End Sub
 
-    Private Sub OnApplyReceipent(ByVal Sender As Object, ByVal bullS As Object)
+    Private Sub OnApplyReceipent(ByVal Sender As Object, ByVal e As Object)
         Dim txtText As SensePanelTextboxItem : txtText = CType(Sender, SensePanelTextboxItem)
         Dim strRecip As String
         If txtText.Text = "" Then strRecip = ";" Else strRecip = txtText.Text
@@ -414,12 +414,12 @@ Partial Public Class FormMainPanel
             AzanNotification.Icon = New Icon(assem.GetManifestResourceStream("SalatReminder.Masjid(16).ico"), 16, 16)
             AzanNotification.Caption = "Salat Reminder - " & SelectedLanguageText(42)
             AzanNotification.Critical = False
-            Dim sNotificationWorry As New System.Text.StringBuilder
-            sNotificationWorry.Append("<html><body>")
-            sNotificationWorry.Append("<font color=""#444444""><b>Calling for Prayer...</b></font>")
-            sNotificationWorry.Append("<br><br><br><br><p align=""right""><a href=""dissmiss"">Stop</a></p>")
-            sNotificationWorry.Append("</body></html>")
-            AzanNotification.Text = sNotificationWorry.ToString
+            Dim sNotificationHtml As New System.Text.StringBuilder
+            sNotificationHtml.Append("<html><body>")
+            sNotificationHtml.Append("<font color=""#444444""><b>Calling for Prayer...</b></font>")
+            sNotificationHtml.Append("<br><br><br><br><p align=""right""><a href=""dissmiss"">Stop</a></p>")
+            sNotificationHtml.Append("</body></html>")
+            AzanNotification.Text = sNotificationHtml.ToString
             AzanNotification.InitialDuration = 18
 
 
@@ -525,7 +525,7 @@ Partial Public Class FormMainPanel
         ShortTimeToDateTime = Now.Date & returnThisDT(0) & ":00 " & returnThisDT(1)
     End Function
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormMainPanel_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             Dim dtNow As DateTime = DateAndTime.Now
@@ -698,50 +698,50 @@ Partial Public Class FormMainPanel
             MenuItemRTime.Text = SelectedLanguageText(27)
             MenuItemAzan.Text = SelectedLanguageText(42)
 
-            Dim oItmSecond As SensePanelTimeItem : oItmSecond = New SensePanelTimeItem("sFajarTime")
-            oItmSecond.Name = "sFajarTime"
-            oItmSecond.PrimaryText = SelectedLanguageText(3) & ":"
-            oItmSecond.SecondaryText = SelectedLanguageText(4) & ": " & LabelSunrizeTime.Text
+            Dim oItmTime As SensePanelTimeItem : oItmTime = New SensePanelTimeItem("sFajarTime")
+            oItmTime.Name = "sFajarTime"
+            oItmTime.PrimaryText = SelectedLanguageText(3) & ":"
+            oItmTime.SecondaryText = SelectedLanguageText(4) & ": " & LabelSunrizeTime.Text
             'if french had quirks for meridiem
-            oItmSecond.SecondaryText = Replace(oItmSecond.SecondaryText, "AM", SecAMPM(1))
-            oItmSecond.SecondaryText = Replace(oItmSecond.SecondaryText, "PM", SecAMPM(2))
-            oItmSecond.AutoShowDialog = False
-            oItmSecond.Time = New StedySoft.SenseSDK.Time(CType(LabelFajarTime.Text, Date))
-            oItmSecond.Enabled = False
-            sMainPanelListControl.AddItem(oItmSecond)
+            oItmTime.SecondaryText = Replace(oItmTime.SecondaryText, "AM", SecAMPM(1))
+            oItmTime.SecondaryText = Replace(oItmTime.SecondaryText, "PM", SecAMPM(2))
+            oItmTime.AutoShowDialog = False
+            oItmTime.Time = New StedySoft.SenseSDK.Time(CType(LabelFajarTime.Text, Date))
+            oItmTime.Enabled = False
+            sMainPanelListControl.AddItem(oItmTime)
 
-            oItmSecond = New SensePanelTimeItem("sZoharTime")
-            oItmSecond.Name = "sZoharTime"
-            oItmSecond.PrimaryText = SelectedLanguageText(5) & ":"
-            oItmSecond.AutoShowDialog = False
-            oItmSecond.Time = New StedySoft.SenseSDK.Time(CType(LabelZoharTime.Text, Date))
-            oItmSecond.Enabled = False
-            sMainPanelListControl.AddItem(oItmSecond)
+            oItmTime = New SensePanelTimeItem("sZoharTime")
+            oItmTime.Name = "sZoharTime"
+            oItmTime.PrimaryText = SelectedLanguageText(5) & ":"
+            oItmTime.AutoShowDialog = False
+            oItmTime.Time = New StedySoft.SenseSDK.Time(CType(LabelZoharTime.Text, Date))
+            oItmTime.Enabled = False
+            sMainPanelListControl.AddItem(oItmTime)
 
-            oItmSecond = New SensePanelTimeItem("sAsarTime")
-            oItmSecond.Name = "sAsarTime"
-            oItmSecond.PrimaryText = SelectedLanguageText(6) & ":"
-            oItmSecond.AutoShowDialog = False
-            oItmSecond.Time = New StedySoft.SenseSDK.Time(CType(LabelAsarTime.Text, Date))
-            oItmSecond.Enabled = False
-            sMainPanelListControl.AddItem(oItmSecond)
+            oItmTime = New SensePanelTimeItem("sAsarTime")
+            oItmTime.Name = "sAsarTime"
+            oItmTime.PrimaryText = SelectedLanguageText(6) & ":"
+            oItmTime.AutoShowDialog = False
+            oItmTime.Time = New StedySoft.SenseSDK.Time(CType(LabelAsarTime.Text, Date))
+            oItmTime.Enabled = False
+            sMainPanelListControl.AddItem(oItmTime)
 
-            oItmSecond = New SensePanelTimeItem("sMagribTime")
-            oItmSecond.Name = "sMagribTime"
-            oItmSecond.PrimaryText = SelectedLanguageText(7) & ":"
-            oItmSecond.AutoShowDialog = False
-            oItmSecond.Time = New StedySoft.SenseSDK.Time(CType(LabelMagribTime.Text, Date))
-            oItmSecond.Enabled = False
-            sMainPanelListControl.AddItem(oItmSecond)
+            oItmTime = New SensePanelTimeItem("sMagribTime")
+            oItmTime.Name = "sMagribTime"
+            oItmTime.PrimaryText = SelectedLanguageText(7) & ":"
+            oItmTime.AutoShowDialog = False
+            oItmTime.Time = New StedySoft.SenseSDK.Time(CType(LabelMagribTime.Text, Date))
+            oItmTime.Enabled = False
+            sMainPanelListControl.AddItem(oItmTime)
 
-            oItmSecond = New SensePanelTimeItem("sIshaTime")
-            oItmSecond.Name = "sIshaTime"
-            oItmSecond.PrimaryText = SelectedLanguageText(8) & ":"
-            oItmSecond.AutoShowDialog = False
-            oItmSecond.Time = New StedySoft.SenseSDK.Time(CType(LabelIshaTime.Text, Date))
-            oItmSecond.Enabled = False
-            Dim nHeight As Integer = oItmSecond.Height
-            sMainPanelListControl.AddItem(oItmSecond)
+            oItmTime = New SensePanelTimeItem("sIshaTime")
+            oItmTime.Name = "sIshaTime"
+            oItmTime.PrimaryText = SelectedLanguageText(8) & ":"
+            oItmTime.AutoShowDialog = False
+            oItmTime.Time = New StedySoft.SenseSDK.Time(CType(LabelIshaTime.Text, Date))
+            oItmTime.Enabled = False
+            Dim nHeight As Integer = oItmTime.Height
+            sMainPanelListControl.AddItem(oItmTime)
 
             Dim oItmDevider As SensePanelDividerItem : oItmDevider = New SensePanelDividerItem("senseDevider1", "")
             oItmDevider.Name = "senseDevider1"
@@ -915,26 +915,26 @@ Partial Public Class FormMainPanel
     End Sub
     Private Sub sAppointmentCheck()
         Try
-            Dim LanguageFile As String
+            Dim strSettingsLine As String
             Dim srReader As StreamReader
-            LanguageFile = ""
+            strSettingsLine = ""
             Dim bDirExists As Boolean = Directory.Exists(strAppFolder)
             If bDirExists Then
                 bDirExists = File.Exists(strAppFolder & "\Settings.ini")
                 srReader = Nothing
                 If bDirExists Then
                     srReader = File.OpenText(strAppFolder & "\Settings.ini")
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
-                    LanguageFile = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
+                    strSettingsLine = srReader.ReadLine
                 End If
                 srReader.Dispose()
                 srReader = Nothing
-                MenuApp.Checked = (LanguageFile = 1)
+                MenuApp.Checked = (strSettingsLine = 1)
             End If
 
 
@@ -1097,7 +1097,7 @@ Partial Public Class FormMainPanel
         Try
 
             Dim aTime(4) As Double
-            Dim tFajr As Double = -1
+            Dim tHoursTo As Double = -1
             Dim tSalatTime As Double
 
             Dim lTime As Integer
@@ -1117,10 +1117,10 @@ Partial Public Class FormMainPanel
                 aTime(lTime) = tSpan.TotalHours
             Next
             For lTime = 0 To 4
-                tFajr = aTime(lTime)
-                If tFajr >= 0 Then
-                    If tSalatTime > tFajr Then
-                        tSalatTime = tFajr
+                tHoursTo = aTime(lTime)
+                If tHoursTo >= 0 Then
+                    If tSalatTime > tHoursTo Then
+                        tSalatTime = tHoursTo
                         intNextAlarmTime = lTime
                         dtNewDate = aSalatTimes(lTime)
                     End If
@@ -1229,14 +1229,14 @@ Partial Public Class FormMainPanel
         End Try
     End Function
     Private Sub WriteDayEnded(Optional ByVal DeleteIt As Boolean = False)
-        Dim srReader As StreamWriter = Nothing
+        Dim swDayEnded As StreamWriter = Nothing
         Dim strPrevFileName As String : strPrevFileName = Format(DateAdd("d", -1, theNowDate), "yyyyMMdd")
         If DeleteIt Then
             If File.Exists(strAppFolder & "\" & strPrevFileName) Then File.Delete(strAppFolder & "\" & strPrevFileName)
         Else
-            srReader = New StreamWriter(strAppFolder & "\" & Format(theNowDate, "yyyyMMdd"))
-            srReader.Flush()
-            srReader.Close()
+            swDayEnded = New StreamWriter(strAppFolder & "\" & Format(theNowDate, "yyyyMMdd"))
+            swDayEnded.Flush()
+            swDayEnded.Close()
         End If
     End Sub
     Private Sub senseBtnStop_Click(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -1352,7 +1352,7 @@ Partial Public Class FormMainPanel
                         aTimes(intTime) = theNowDate.Date.Add(TimeSpan.Parse(aDay(intTime + 1)))
                         aLabels(intTime).Text = Format(aTimes(intTime), "h:mm tt")
                     Next
-                    strSunrise = aTimes(1)
+                    dtSunrise = aTimes(1)
                     aSalatTimes = New Date() {aTimes(0), aTimes(2), aTimes(3), aTimes(4), aTimes(5)}
                     AlarmDay = theNowDate.Date
                     Return True
@@ -1410,7 +1410,7 @@ Partial Public Class FormMainPanel
     End Sub
 
 
-    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub FormMainPanel_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = 38 Then
         End If
         If e.KeyCode = 40 Then
@@ -1434,11 +1434,11 @@ Partial Public Class FormMainPanel
     Public Sub SendIt(ByVal strMessage As String)
         If Not MenuItemSMSDisabled.Checked Then
             Dim selMulti() As String = Nothing
-            Dim HowManyRecipients As Integer = 0
+            Dim intRecipient As Integer = 0
             Try
                 selMulti = Split(Me.strRecipient, ";")
-                For HowManyRecipients = 0 To selMulti.Length - 1
-                    SendSMSMessage(selMulti(HowManyRecipients), strMessage)
+                For intRecipient = 0 To selMulti.Length - 1
+                    SendSMSMessage(selMulti(intRecipient), strMessage)
                     Thread.Sleep(300)
                 Next
 
@@ -1502,7 +1502,7 @@ Partial Public Class FormMainPanel
     End Sub
     Private Sub MenuApp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuApp.Click
         Dim strInfo As String = ""
-        Dim regEdit As StreamReader
+        Dim settingsReader As StreamReader
         Me.Enabled = False
         senseBtnMinimize_Click(Nothing, Nothing)
         senseBtnStop_Click(Nothing, Nothing)
@@ -1516,18 +1516,18 @@ Partial Public Class FormMainPanel
         If bDirExists Then
             bDirExists = File.Exists(strAppFolder & "\Settings.ini")
         End If
-        regEdit = Nothing
+        settingsReader = Nothing
         If bDirExists Then
-            regEdit = File.OpenText(strAppFolder & "\Settings.ini")
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
-            strInfo = strInfo & regEdit.ReadLine & vbCrLf
+            settingsReader = File.OpenText(strAppFolder & "\Settings.ini")
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
+            strInfo = strInfo & settingsReader.ReadLine & vbCrLf
             'appointment - varible
-            regEdit.Dispose()
-            regEdit = Nothing
+            settingsReader.Dispose()
+            settingsReader = Nothing
             If MenuApp.Checked Then
                 strInfo = strInfo & "1" & vbCrLf
             Else
@@ -1825,17 +1825,17 @@ Partial Public Class FormMainPanel
 
         oItmMore.Visible = False
 
-        Dim oItmText As SensePanelNumericItem : oItmText = New SensePanelNumericItem
-        oItmText.Name = "ReminderTime"
-        oItmText.AutoShowDialog = True
-        oItmText.AutoShowDialogText = SelectedLanguageText(27)
-        oItmText.PrimaryText = SelectedLanguageText(27)
-        oItmText.Value = SetOrGetReminderTimeFromReg("")
+        Dim oItmNumeric As SensePanelNumericItem : oItmNumeric = New SensePanelNumericItem
+        oItmNumeric.Name = "ReminderTime"
+        oItmNumeric.AutoShowDialog = True
+        oItmNumeric.AutoShowDialogText = SelectedLanguageText(27)
+        oItmNumeric.PrimaryText = SelectedLanguageText(27)
+        oItmNumeric.Value = SetOrGetReminderTimeFromReg("")
 
-        AddHandler oItmText.OnValueChanged, AddressOf OnReminderTimeChange
+        AddHandler oItmNumeric.OnValueChanged, AddressOf OnReminderTimeChange
 
         sMainPanelListControl.AddItem(oItmMore)
-        oItmMore.Children.Add(oItmText)
+        oItmMore.Children.Add(oItmNumeric)
 
         sMainPanelListControl.FocusedItem = sMainPanelListControl("OptionsListMoreItemName")
         sMainPanelListControl.ShowChildren()
@@ -1885,12 +1885,12 @@ Partial Public Class FormMainPanel
     Private Sub AzanCall(Optional ByVal isFajr As Boolean = False)
         Try
             If Me.MenuItemAzan.Checked Then
-                Dim intHalfVolume As Integer = Volumes.HIGH
+                Dim intAzanVolume As Integer = Volumes.HIGH
                 Dim intOriginalVolume As Integer = 0
                 Dim tmrCycles As Long = 0
                 Try
                     waveOutGetVolume(IntPtr.Zero, intOriginalVolume)
-                    waveOutSetVolume(IntPtr.Zero, intHalfVolume)
+                    waveOutSetVolume(IntPtr.Zero, intAzanVolume)
                     ConfigNotification()
                 Catch ex As Exception
                     MessageBox.Show("ErrCode: AC05")
