@@ -96,12 +96,10 @@ Partial Public Class FormMainPanel
     Private Sub readLanguage()
         Dim LanguageReader As StreamReader = Nothing
         Try
-            Dim LanguageStartPosition As Integer
             Dim LanguageLine As String
             Dim tempArray() As String
             LanguageLine = ""
             LanguageReader = File.OpenText(SetOrGetLanguagePathInReg(""))
-            LanguageStartPosition = 0
             Dim getIndex As Integer
             For getIndex = 0 To 80
                 LanguageLine = LanguageReader.ReadLine
@@ -238,8 +236,7 @@ Partial Public Class FormMainPanel
     End Function
     Private Sub CancelCeSchedule()
         Dim AppToRun As String = """" & FullAppName & """,bg" 'run background actions only (see last part of command ,bg)
-        Dim boolOutBoolean As Boolean
-        boolOutBoolean = CeRunAppAtTime(AppToRun, IntPtr.Zero)
+        CeRunAppAtTime(AppToRun, IntPtr.Zero)
     End Sub
 
     Private Function IsNumber(ByVal StringToCheck As String) As Boolean
@@ -438,7 +435,6 @@ Partial Public Class FormMainPanel
     End Sub
     Private Sub OnResponseSubmitted(ByVal obj As System.Object, _
                                     ByVal resevent As ResponseSubmittedEventArgs) Handles AzanNotification.ResponseSubmitted
-        Dim sb As New System.Text.StringBuilder
         If (resevent.Response = "dissmiss") Then
             If Not AzanNotification Is Nothing Then AzanNotification.Dispose()
             StopAzan()
@@ -528,7 +524,6 @@ Partial Public Class FormMainPanel
     Private Sub FormMainPanel_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
-            Dim dtNow As DateTime = DateAndTime.Now
 
             MainPanel.Visible = False
             '//Power Cycle - WunderBar
@@ -1017,7 +1012,7 @@ Partial Public Class FormMainPanel
                     appointment.Subject = appSubject
                     appointment.Categories = "Salat Reminder - SMS"
 
-                    appointment.ReminderMinutesBeforeStart = CType(Me.TimeReminderOffset, Integer)
+                    appointment.ReminderMinutesBeforeStart = Me.TimeReminderOffset
                     appointment.Update()
                     appointment = Nothing
                     omgr.Dispose()
@@ -1108,7 +1103,7 @@ Partial Public Class FormMainPanel
             lTime = 0
 
             dtTimeNow = Nothing
-            TimeNow = theNowDate.ToShortTimeString.ToString
+            TimeNow = theNowDate.ToShortTimeString
             dtTimeNow = GetTimeFromSystemTime(theNowDate.Month, theNowDate.Day, theNowDate.Hour & ":" & theNowDate.Minute)
             dtTimeNow = DateAdd("n", 15, dtTimeNow) 'just go 15 minutes in the future, so we dont get the alarm go off due to processing
 
@@ -1176,11 +1171,11 @@ Partial Public Class FormMainPanel
             If RunIt Then
                 dtTimeNow = Date.Now
                 If Format(AlarmDay, "MMddyyyy") = Format(DateAndTime.Today, "MMddyyyy") Then
-                    TimeNow = dtTimeNow.ToShortTimeString.ToString
+                    TimeNow = dtTimeNow.ToShortTimeString
                 Else
                     If Format(AlarmDay, "MMddyyyy") <> Format(DateAndTime.Today, "MMddyyyy") Then
                         If ChangeDay(False) Then
-                            TimeNow = dtTimeNow.ToShortTimeString.ToString
+                            TimeNow = dtTimeNow.ToShortTimeString
                         End If
                     End If
                 End If
@@ -1197,12 +1192,12 @@ Partial Public Class FormMainPanel
             dtTimeNow = Date.Now
 
             If Format(AlarmDay, "MMddyyyy") = Format(DateAndTime.Today, "MMddyyyy") Then
-                TimeNow = dtTimeNow.ToShortTimeString.ToString
+                TimeNow = dtTimeNow.ToShortTimeString
                 CheckTime()
             Else
                 If Format(AlarmDay, "MMddyyyy") <> Format(DateAndTime.Today, "MMddyyyy") Then
                     If ChangeDay(False) Then
-                        TimeNow = dtTimeNow.ToShortTimeString.ToString
+                        TimeNow = dtTimeNow.ToShortTimeString
                         CheckTime()
                     End If
                 End If
@@ -1396,12 +1391,12 @@ Partial Public Class FormMainPanel
         Dim dtTimeNow As Date : dtTimeNow = Nothing
         dtTimeNow = theNowDate
         If Format(AlarmDay, "MMddyyyy") = Format(DateAndTime.Today, "MMddyyyy") Then
-            TimeNow = dtTimeNow.ToShortTimeString.ToString
+            TimeNow = dtTimeNow.ToShortTimeString
             CheckTime()
         Else
             If Format(AlarmDay, "MMddyyyy") <> Format(DateAndTime.Today, "MMddyyyy") Then
                 If ChangeDay(False) Then
-                    TimeNow = dtTimeNow.ToShortTimeString.ToString
+                    TimeNow = dtTimeNow.ToShortTimeString
                     CheckTime()
                 End If
             End If
@@ -1411,15 +1406,15 @@ Partial Public Class FormMainPanel
 
 
     Private Sub FormMainPanel_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        If e.KeyCode = 38 Then
+        If e.KeyCode = Keys.Up Then
         End If
-        If e.KeyCode = 40 Then
+        If e.KeyCode = Keys.Down Then
         End If
-        If e.KeyCode = 37 Then
+        If e.KeyCode = Keys.Left Then
         End If
-        If e.KeyCode = 39 Then
+        If e.KeyCode = Keys.Right Then
         End If
-        If e.KeyCode = 13 Then
+        If e.KeyCode = Keys.Enter Then
 
         End If
     End Sub
@@ -1456,8 +1451,7 @@ Partial Public Class FormMainPanel
         If TimerNew Is Nothing Then
             TimerNew = New System.Windows.Forms.Timer()
         End If
-        Dim u As Integer : u = 60000 'Every minute
-        TimerNew.Interval = u
+        TimerNew.Interval = 60000 'Every minute
         TimerNew.Enabled = True
         RemoveHandler TimerNew.Tick, AddressOf TimerNew_Tick
         AddHandler TimerNew.Tick, AddressOf TimerNew_Tick
@@ -1633,7 +1627,7 @@ Partial Public Class FormMainPanel
             checkSite.Timeout = 10000
             Application.DoEvents()
             Dim response As System.Net.HttpWebResponse = checkSite.GetResponse
-            If CType(response.StatusCode, Int32) = 200 Then
+            If response.StatusCode = HttpStatusCode.OK Then
                 Dim rStream As IO.StreamReader = New IO.StreamReader(response.GetResponseStream(), System.Text.Encoding.ASCII)
                 Dim responseData As String
                 Dim ansMsgBox As Integer : ansMsgBox = 0
@@ -1695,7 +1689,7 @@ Partial Public Class FormMainPanel
             Using dlBrush As Brush = New SolidBrush(Color.White)
                 Using dlFormat As StringFormat = New StringFormat()
                     dlFormat.Alignment = StringAlignment.Near
-                    dlFormat.FormatFlags = POWER_FORCE
+                    dlFormat.FormatFlags = StringFormatFlags.NoWrap
                     g.DrawString(senseDownloading, dlFont, dlBrush, dlRect, dlFormat)
                 End Using
             End Using
@@ -1734,7 +1728,7 @@ Partial Public Class FormMainPanel
             Dim http As HttpWebRequest = CType(System.Net.WebRequest.Create("http://updates.example/xFiles/SalatReminder-SMS/SalatReminder-SMS.CAB"), HttpWebRequest)
             http.Timeout = 30000
             Dim response As HttpWebResponse : response = CType(http.GetResponse(), HttpWebResponse)
-            If CType(response.StatusCode, Int32) = 200 Then
+            If response.StatusCode = HttpStatusCode.OK Then
                 dlStream = response.GetResponseStream
                 Dim read As Integer : read = 0
                 If response.ContentLength < 5000 Then
@@ -1878,7 +1872,7 @@ Partial Public Class FormMainPanel
     'azan code
     Private Sub StopAzan()
         SndClose(hSound)
-        SndStop(1, IntPtr.Zero)
+        SndStop(SND_SCOPE_PROCESS, IntPtr.Zero)
         AzanNotification.Dispose()
         AzanNotification = Nothing
     End Sub
@@ -2098,13 +2092,13 @@ Partial Public Class FormMainPanel
 
             ' application name
             Using titleFont As New Font("Helvetica Neue OTS", CType(screenHeight / 80, Single), FontStyle.Bold)
-                Dim strTitle As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name.ToString
+                Dim strTitle As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Name
                 Dim titleSize As SizeF = g.MeasureString(strTitle, titleFont)
                 Dim titleRect As New Rectangle(Resolution.LRMargin, CInt(imgTop - titleSize.Height - 5.0F), screenWidth - Resolution.LRMargin * 2, CInt(titleSize.Height))
                 Using textBrush As Brush = New SolidBrush(Color.White)
                     Using textFormat As New StringFormat()
                         textFormat.Alignment = StringAlignment.Center
-                        textFormat.FormatFlags = POWER_FORCE
+                        textFormat.FormatFlags = StringFormatFlags.NoWrap
                         g.DrawString(strTitle, titleFont, textBrush, titleRect, textFormat)
                     End Using
                 End Using
@@ -2122,7 +2116,7 @@ Partial Public Class FormMainPanel
                 Using textBrush As Brush = New SolidBrush(Color.White)
                     Using textFormat As New StringFormat()
                         textFormat.Alignment = StringAlignment.Center
-                        textFormat.FormatFlags = POWER_FORCE
+                        textFormat.FormatFlags = StringFormatFlags.NoWrap
                         g.DrawString(strVersion, versionFont, textBrush, versionRect, textFormat)
                     End Using
                 End Using
@@ -2138,7 +2132,7 @@ Partial Public Class FormMainPanel
                 Using textBrush As Brush = New SolidBrush(Color.White)
                     Using textFormat As New StringFormat()
                         textFormat.Alignment = StringAlignment.Center
-                        textFormat.FormatFlags = POWER_FORCE
+                        textFormat.FormatFlags = StringFormatFlags.NoWrap
                         g.DrawString(strAuthor, authorFont, textBrush, authorRect, textFormat)
                     End Using
                 End Using
@@ -2152,7 +2146,7 @@ Partial Public Class FormMainPanel
                 Using textBrush As Brush = New SolidBrush(Color.White)
                     Using textFormat As New StringFormat()
                         textFormat.Alignment = StringAlignment.Center
-                        textFormat.FormatFlags = POWER_FORCE
+                        textFormat.FormatFlags = StringFormatFlags.NoWrap
                         g.DrawString(strLine, italicFont, textBrush, lineRect, textFormat)
                     End Using
                 End Using
@@ -2167,7 +2161,7 @@ Partial Public Class FormMainPanel
                 Using textBrush As Brush = New SolidBrush(Color.White)
                     Using textFormat As New StringFormat()
                         textFormat.Alignment = StringAlignment.Near
-                        textFormat.FormatFlags = POWER_FORCE
+                        textFormat.FormatFlags = StringFormatFlags.NoWrap
                         g.DrawString(strCredits, creditsFont, textBrush, creditsRect, textFormat)
                     End Using
                 End Using
