@@ -78,7 +78,7 @@ Partial Public Class FormMainPanel
     Public Shared ExitOrApply(1) As String
     Public Shared itmHeaderText As String = ""
     Public TimerNew As System.Windows.Forms.Timer
-    Private intNextAlarmTime As Integer
+    Private intNextSalat As Integer
     Private senseDownloading As String
 
     Public oItm As SensePanelButtonItem 'used for easier button disabler
@@ -366,7 +366,7 @@ Partial Public Class FormMainPanel
         oItmText.LabelText = Replace(SelectedLanguageText(36), ") ", ")" & vbCrLf, 1, -1, CompareMethod.Binary) & " ;" & vbCrLf & SelectedLanguageText(37) & ":" & vbCrLf & "     15555550100;15555550123"
         oItmText.ShowSeparator = False
         AddHandler oItmText.GotFocus, AddressOf sip_EnabledChanged
-        AddHandler oItmText.TextChanged, AddressOf OnApplyReceipent
+        AddHandler oItmText.TextChanged, AddressOf OnApplyRecipient
 
 
         sMainPanelListControl.AddItem(oItmMore)
@@ -391,7 +391,7 @@ Partial Public Class FormMainPanel
         Me.Enabled = True
     End Sub
 
-    Private Sub OnApplyReceipent(ByVal Sender As Object, ByVal e As Object)
+    Private Sub OnApplyRecipient(ByVal Sender As Object, ByVal e As Object)
         Dim txtText As SensePanelTextboxItem : txtText = CType(Sender, SensePanelTextboxItem)
         Dim strRecip As String
         If txtText.Text = "" Then strRecip = ";" Else strRecip = txtText.Text
@@ -792,7 +792,7 @@ Partial Public Class FormMainPanel
                 If Not oItm Is Nothing Then oItm.Enabled = True
             End If
 
-            Select Case intNextAlarmTime
+            Select Case intNextSalat
                 Case 0
 
                     Me.LabelFajarTime.Font = New Font("Tahoma", 8, FontStyle.Regular Or FontStyle.Bold)
@@ -1116,7 +1116,7 @@ Partial Public Class FormMainPanel
                 If tHoursTo >= 0 Then
                     If tSalatTime > tHoursTo Then
                         tSalatTime = tHoursTo
-                        intNextAlarmTime = lTime
+                        intNextSalat = lTime
                         dtNewDate = aSalatTimes(lTime)
                     End If
                 End If
@@ -1129,7 +1129,7 @@ Partial Public Class FormMainPanel
             Me.LabelIshaTime.Font = New Font("Tahoma", 9, FontStyle.Regular)
 
             Dim item As SensePanelTimeItem = Nothing
-            Select Case intNextAlarmTime
+            Select Case intNextSalat
                 Case 0
 
                     Me.LabelFajarTime.Font = New Font("Tahoma", 8, FontStyle.Regular Or FontStyle.Bold)
@@ -1155,7 +1155,7 @@ Partial Public Class FormMainPanel
             If dtNewDate = dtNewDate.MinValue Then
                 If ChangeDay(True) Then SetNextAlarm()
             End If
-            SetNextAlarm = intNextAlarmTime
+            SetNextAlarm = intNextSalat
 
         Catch ex As Exception
             MessageBox.Show("ErrCode: SNA01")
