@@ -145,9 +145,7 @@ Partial Public Class FormMainPanel
         Dim intFiles As Integer
         Dim mi As MenuItem
         Try
-            ReDim strFiles(0)
             strFiles = Directory.GetFiles((strAppFolder & "\Languages"), "???.Language")
-            intFiles = 0
             For intFiles = 0 To strFiles.Length - 1
                 mi = New MenuItem()
                 mi.Text = GetLanguageName(strFiles(intFiles))
@@ -270,7 +268,6 @@ Partial Public Class FormMainPanel
         Application.DoEvents()
         Dim strAddedContact As String
 
-        strRecipients = ""
         strRecipients = GetRecipient()
         strAddedContact = sGetContact()
         If strAddedContact <> "" Then strRecipients = strRecipients & ";" & strAddedContact
@@ -355,7 +352,7 @@ Partial Public Class FormMainPanel
 
         'remove leading ";"
         While DataRecipient.StartsWith(";")
-            If DataRecipient.StartsWith(";") Then DataRecipient = DataRecipient.Remove(0, 1)
+            DataRecipient = DataRecipient.Remove(0, 1)
         End While
         oItmText = New SensePanelTextboxItem
         oItmText.Name = "Recipients"
@@ -377,7 +374,6 @@ Partial Public Class FormMainPanel
 
         itmHeaderText = itmHeader.Text
         MenuItem_Exit.Text = ExitOrApply(1)
-        itmHeaderText = itmHeader.Text
         itmHeader.Text = SelectedLanguageText(12)
         Application.DoEvents()
         Dim srRecipient As StreamWriter
@@ -757,7 +753,7 @@ Partial Public Class FormMainPanel
             sMainPanelListControl.AddItem(oBtn)
 
 
-            oBtn = New SensePanelButtonItem("senseBtnStart")
+            oBtn = New SensePanelButtonItem("senseBtnStop")
             oBtn.Height = nHeight
             oBtn.Text = SelectedLanguageText(10)
             oBtn.Name = "senseBtnStop"
@@ -766,7 +762,7 @@ Partial Public Class FormMainPanel
             AddHandler oBtn.OnClick, AddressOf OnButtonItemClick
             sMainPanelListControl.AddItem(oBtn)
 
-            oBtn = New SensePanelButtonItem("senseBtnStart")
+            oBtn = New SensePanelButtonItem("senseBtnRecipient")
             oBtn.Height = nHeight
             oBtn.Text = SelectedLanguageText(12)
             oBtn.Name = "senseBtnRecipient"
@@ -775,7 +771,7 @@ Partial Public Class FormMainPanel
             sMainPanelListControl.AddItem(oBtn)
 
 
-            oBtn = New SensePanelButtonItem("senseBtnStart")
+            oBtn = New SensePanelButtonItem("senseBtnMinimize")
             oBtn.Height = nHeight
             oBtn.Text = ExitOrApply(0)
             oBtn.Name = "senseBtnMinimize"
@@ -943,8 +939,7 @@ Partial Public Class FormMainPanel
         Dim omgr As Microsoft.WindowsMobile.PocketOutlook.OutlookSession
         Dim item As Integer
         Dim appointment As Microsoft.WindowsMobile.PocketOutlook.Appointment
-        Dim appExist As Boolean = CheckOutlookCalendarExist
-        appExist = False
+        Dim appExist As Boolean = False
         Try
             omgr = New Microsoft.WindowsMobile.PocketOutlook.OutlookSession
             For item = 0 To omgr.Appointments.Items.Count - 1
@@ -1673,10 +1668,10 @@ Partial Public Class FormMainPanel
         If TimerNew IsNot Nothing Then TimerNew.Enabled = True
     End Sub
     Private Sub OnDlRender(ByVal g As System.Drawing.Graphics)
-        Dim screenwith As Integer
+        Dim screenWidth As Integer
         Dim screenHeight As Integer
         screenHeight = Screen.PrimaryScreen.Bounds.Height
-        screenwith = Screen.PrimaryScreen.Bounds.Width
+        screenWidth = Screen.PrimaryScreen.Bounds.Width
         Dim verticalAlignment As Integer
         verticalAlignment = CType(screenHeight / 2, Integer)
 
@@ -1684,7 +1679,7 @@ Partial Public Class FormMainPanel
             Dim dlRect As Rectangle
 
             Dim dlSize As SizeF = g.MeasureString(senseDownloading, dlFont)
-            dlRect = New Rectangle(Resolution.LRMargin, verticalAlignment, screenwith - (Resolution.LRMargin * 2), CType(dlSize.Height, Int32))
+            dlRect = New Rectangle(Resolution.LRMargin, verticalAlignment, screenWidth - (Resolution.LRMargin * 2), CType(dlSize.Height, Int32))
 
             Using dlBrush As Brush = New SolidBrush(Color.White)
                 Using dlFormat As StringFormat = New StringFormat()
