@@ -239,15 +239,15 @@ Partial Public Class FormMainPanel
 
     Private Function IsNumber(ByVal StringToCheck As String) As Boolean
         Dim iLen As Integer
-        Dim int As Integer
+        Dim intChar As Integer
         If StringToCheck = "" Then
             IsNumber = False
         Else
             iLen = Len(StringToCheck) - 1
 
-            For int = 0 To iLen
+            For intChar = 0 To iLen
 
-                If Not Char.IsNumber(StringToCheck.Chars(int)) Then
+                If Not Char.IsNumber(StringToCheck.Chars(intChar)) Then
                     IsNumber = False
                     Exit Function
                 End If
@@ -446,8 +446,7 @@ Partial Public Class FormMainPanel
         Dim enumerator As Microsoft.WindowsMobile.PocketOutlook.ContactCollection.ContactCollectionEnumerator = _
             ol.Contacts.Items.GetEnumerator()
 
-        Dim mblNum As Integer
-        Dim sCont As Microsoft.WindowsMobile.PocketOutlook.Contact
+        Dim ansMsgBox As Integer
 
         chooseDialog.Title = SelectedLanguageText(12)
         result = chooseDialog.ShowDialog()
@@ -455,13 +454,12 @@ Partial Public Class FormMainPanel
         If result = DialogResult.OK Then
             If strRecipient = "" Then
                 strRecipient = chooseDialog.SelectedContact.MobileTelephoneNumber
-                sCont = chooseDialog.SelectedContact
             Else
                 strRecipient = strRecipient & ";" & chooseDialog.SelectedContact.MobileTelephoneNumber
             End If
-            mblNum = MsgBox(SelectedLanguageText(38), vbYesNo + vbQuestion, SelectedLanguageText(39))
+            ansMsgBox = MsgBox(SelectedLanguageText(38), vbYesNo + vbQuestion, SelectedLanguageText(39))
 
-            Do While mblNum = vbYes
+            Do While ansMsgBox = vbYes
                 result = chooseDialog.ShowDialog()
                 If result = DialogResult.OK Then
                     If strRecipient = "" Then
@@ -469,9 +467,9 @@ Partial Public Class FormMainPanel
                     Else
                         strRecipient = strRecipient & ";" & chooseDialog.SelectedContact.MobileTelephoneNumber
                     End If
-                    mblNum = MsgBox(SelectedLanguageText(39) & "?", vbYesNo + vbQuestion, SelectedLanguageText(39))
+                    ansMsgBox = MsgBox(SelectedLanguageText(39) & "?", vbYesNo + vbQuestion, SelectedLanguageText(39))
                 Else
-                    mblNum = vbNo
+                    ansMsgBox = vbNo
                 End If
             Loop
         End If
@@ -1022,26 +1020,26 @@ Partial Public Class FormMainPanel
         End If
     End Sub
     Private Sub SetOutlookTask(ByVal TaskWakeUpTime As Date)
-        Dim StrSetThis As String
+        Dim strTaskSubject As String
         Try
             Select Case intTimeTo
                 Case 0
-                    StrSetThis = SelectedLanguageText(47) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
+                    strTaskSubject = SelectedLanguageText(47) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
                 Case 1
-                    StrSetThis = SelectedLanguageText(49) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
+                    strTaskSubject = SelectedLanguageText(49) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
                 Case 2
-                    StrSetThis = SelectedLanguageText(50) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
+                    strTaskSubject = SelectedLanguageText(50) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
                 Case 3
-                    StrSetThis = SelectedLanguageText(51) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
+                    strTaskSubject = SelectedLanguageText(51) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
                 Case 4
-                    StrSetThis = SelectedLanguageText(52) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
+                    strTaskSubject = SelectedLanguageText(52) & " " & Format(TaskWakeUpTime.AddMinutes(TimeReminderOffset), "hh:mm tt")
                 Case Else
-                    StrSetThis = "Not good :D"
+                    strTaskSubject = "Not good :D"
             End Select
 
             'if french had quirks for meridiem
-            StrSetThis = Replace(StrSetThis, "AM", SecAMPM(1))
-            StrSetThis = Replace(StrSetThis, "PM", SecAMPM(2))
+            strTaskSubject = Replace(strTaskSubject, "AM", SecAMPM(1))
+            strTaskSubject = Replace(strTaskSubject, "PM", SecAMPM(2))
             '/OutlookTask
             If mOutlookSession Is Nothing Then mOutlookSession = New Microsoft.WindowsMobile.PocketOutlook.OutlookSession
             If mTask Is Nothing Then mTask = New Microsoft.WindowsMobile.PocketOutlook.Task
@@ -1057,13 +1055,13 @@ Partial Public Class FormMainPanel
                     mTask.ReminderSound = True
                 End If
                 mTask.ReminderDialog = True
-                mTask.Subject = StrSetThis
+                mTask.Subject = strTaskSubject
                 mTask.DueDate = tskDueDate
                 mTask.StartDate = tskReminder
                 mTask.ReminderSet = True
                 mTask.Categories = "Salat Reminder - SMS"
                 mTask.ReminderTime = New Date(tskReminder.Year, tskReminder.Month, tskReminder.Day, tskReminder.Hour, tskReminder.Minute, tskReminder.Second)
-                mTask.Body = StrSetThis
+                mTask.Body = strTaskSubject
 
                 mOutlookSession.Tasks.Items.Add(mTask)
                 mTask.Update()

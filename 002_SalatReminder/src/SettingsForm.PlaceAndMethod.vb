@@ -13,8 +13,8 @@ Partial Public Class SettingsForm
         Try
             ' A reused item keeps its typed text and old label; only its visibility changes.
             If senseListCtrl.ItemExists("sTextZipCode") = True Then
-                Dim ITZipcode As SensePanelTextboxItem = senseListCtrl("sTextZipCode")
-                ITZipcode.Visible = booVisible
+                Dim ITZipCode As SensePanelTextboxItem = senseListCtrl("sTextZipCode")
+                ITZipCode.Visible = booVisible
             Else
                 Dim ITZipCode As New SensePanelTextboxItem("sTextZipCode")
                 ITZipCode.LayoutSytle = 0
